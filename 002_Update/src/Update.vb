@@ -30,7 +30,7 @@ Public Class Update
             str = reader.ReadToEnd
 
         Catch ex As Exception
-            writeLog(ex)
+            Log.writeLog(ex)
             Console.WriteLine(ex.Message)
             Console.WriteLine(ex.StackTrace)
 
@@ -123,7 +123,7 @@ Public Class Update
             flag = True
 
         Catch ex As Exception
-            writeLog(ex)
+            Log.writeLog(ex)
         End Try
 
         reader = Nothing

@@ -203,7 +203,7 @@ namespace HardwareInfo
 				string result = "";
 				ManagementClass managementClass = new ManagementClass("Win32_NetworkAdapterConfiguration");
 				ManagementObjectCollection instances = managementClass.GetInstances();
-				using ManagementObjectCollection.Enumerator enumerator = instances.GetEnumerator();
+				using ManagementObjectCollection.ManagementObjectEnumerator enumerator = instances.GetEnumerator();
 				while (enumerator.MoveNext())
 				{
 					ManagementObject managementObject = (ManagementObject)enumerator.Current;

@@ -161,6 +161,8 @@ namespace zhfwpt
                 int y = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Size.Height - this.Height - 5;
                 System.Drawing.Point p = new System.Drawing.Point(x, y);
                 this.PointToScreen(p);
+                // The designer's CenterScreen would override the Location set next.
+                this.StartPosition = FormStartPosition.Manual;
                 this.Location = p;
             }
             catch (Exception)
@@ -350,19 +352,18 @@ namespace zhfwpt
             System.IO.StreamWriter sw = null;
             try
             {
-                // The file name has a timestamp to the second. FileMode.Create overwrites a file
-                // made in the same second.
-                string fileName = System.Windows.Forms.Application.StartupPath + "\\HelperVersionInfo@"
-                                    + DateTime.Now.ToString("yyyy-MM-dd_HH-mm-ss") + ".ini";
+                // The updater reads today's file of this name. FileMode.Create overwrites an
+                // earlier file of the same day.
+                string fileName = System.Windows.Forms.Application.StartupPath + "\\update_"
+                                    + DateTime.Now.ToString("yyyy-MM-dd") + ".log";
 
-                // Builds "version%%name@@value%%…". The Substring then cuts only the last
-                // character. For example, version "2.1" and {a:1} give "2.1%%a@@1%%", which is
-                // written as "2.1%%a@@1%".
-                string txt = yywlx + "%%";
+                // Builds "version@name#value@…". The Substring then cuts the last separator. For
+                // example, version "2.1" and {a:1} give "2.1@a#1@", which is written as "2.1@a#1".
+                string txt = yywlx + "@";
                 foreach (string k in list.Keys)
                 {
                     Application.DoEvents();
-                    txt = txt + k + "@@" + list[k] + "%%";
+                    txt = txt + k + "#" + list[k] + "@";
                 }
                 txt = txt.Substring(0, txt.Length - 1);
                 fs = new System.IO.FileStream(fileName, System.IO.FileMode.Create);
@@ -566,8 +567,8 @@ namespace zhfwpt
                     // 获取机器码
                     HardwareInfoReader reader = new HardwareInfoReader();
                     buf = reader.GetFirstWmiValue();
-                    buf = buf + "@@" + reader.GetSecondWmiValue();
-                    buf = buf + "@@" + reader.GetThirdWmiValue();
+                    buf = buf + "@@" + reader.GetBiosSerialNumber();
+                    buf = buf + "@@" + reader.GetDiskSerialNumber();
                     buf = buf + "@@" + reader.GetEnabledMacAddress();
                     // All whitespace is removed so the same machine always sends the same string.
                     buf = Regex.Replace(buf, "\\s", "");
@@ -611,7 +612,7 @@ namespace zhfwpt
                 //更新业务预约ID
                 if (loginInfo.GetTermYyId().Trim().Length != 0)
                 {
-                    AppSettings.TermYyId = loginInfo.GetTermYyId();
+                    AppSettings.ClientId = loginInfo.GetTermYyId();
                 }
                 //更新二维码内容
                 if (loginInfo.GetQrCodeContent().Trim().Length != 0)
@@ -1117,7 +1118,7 @@ namespace zhfwpt
 
             try
             {
-                FrmWeb frmWeb = new FrmWeb("服务台", AppSettings.QrCodeUrl, 1024, 768);
+                FrmWeb frmWeb = new FrmWeb("服务台", AppSettings.LogDirectory, 1024, 768);
                 frmWeb.Show();
 
             }
@@ -1544,8 +1545,8 @@ namespace zhfwpt
                 // 获取机器码
                 HardwareInfoReader reader = new HardwareInfoReader();
                 buf = reader.GetFirstWmiValue();
-                buf = buf + "@@" + reader.GetSecondWmiValue();
-                buf = buf + "@@" + reader.GetThirdWmiValue();
+                buf = buf + "@@" + reader.GetBiosSerialNumber();
+                buf = buf + "@@" + reader.GetDiskSerialNumber();
                 buf = buf + "@@" + reader.GetEnabledMacAddress();
                 buf = Regex.Replace(buf, "\\s", "");
                 log.Info("本地计算机串号：" + buf);
@@ -1579,7 +1580,7 @@ namespace zhfwpt
                 //更新业务预约ID
                 if (loginInfo.GetTermYyId().Trim().Length != 0)
                 {
-                    AppSettings.TermYyId = loginInfo.GetTermYyId();
+                    AppSettings.ClientId = loginInfo.GetTermYyId();
                 }
                 //更新二维码内容
                 if (loginInfo.GetQrCodeContent().Trim().Length != 0)
@@ -1588,7 +1589,7 @@ namespace zhfwpt
                 }
 
                 // Only reached after every check above passed, so IfSuccess is true only here.
-                log.Info("获取到业务预约ID为：" + AppSettings.TermYyId);
+                log.Info("获取到业务预约ID为：" + AppSettings.ClientId);
                 IfSuccess = true;
             }
             catch (Exception ex)

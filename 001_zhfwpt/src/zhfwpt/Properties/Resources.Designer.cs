@@ -77,7 +77,7 @@ namespace zhfwpt.Properties
 			return (System.Drawing.Bitmap)@object;
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap6()
+		internal static System.Drawing.Bitmap LoadCodeBitmap()
 		{
 			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7370), resourceCulture);
 			return (System.Drawing.Bitmap)@object;

@@ -1,0 +1,17 @@
+// Stand-in for the program's hidden string table (Resources2.LocalStrings). It holds no text and
+// decodes nothing: every id stands as the token ".//s<id>", the same from both names.
+namespace Resources2
+{
+    public static class LocalStrings
+    {
+        public static string GetString(int id)
+        {
+            return ".//s" + id;
+        }
+
+        public static string XkM0CWgrCT(int id)
+        {
+            return GetString(id);
+        }
+    }
+}
