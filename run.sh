@@ -3,7 +3,7 @@
 #   ./run.sh test     build everything and run all tests (C# and VB), then print "N passed, N failed"
 #   ./run.sh start    start the stand-in web service, the ActiveMQ broker and 我帮开票
 #   ./run.sh update   start the updater, Update.exe, in out/
-# Without a DISPLAY an Xvfb display is started. Mono finds the Win32 stand-in (stubs/win32) beside
+# Without a DISPLAY an Xvfb display with a window manager (openbox) is started. Mono finds the Win32 stand-in (stubs/win32) beside
 # the programs; for "KERNEL32.DLL", which Mono maps to the process itself, it is preloaded.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
@@ -30,6 +30,7 @@ display() {
         Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &
         export DISPLAY=:99
         sleep 1
+        openbox >/dev/null 2>&1 &
     fi
 }
 
@@ -49,12 +50,33 @@ server() {
     wait_port 8085
 }
 
+# Runs one test assembly with the xUnit console runner under Mono, from a copy beside the tests so
+# that the tests' config is the runner's own (Mono's config system breaks in the runner's own
+# AppDomain once System.Web.Services reads its section) and StartupPath is the tests' folder.
+run_tests() {
+    local bin=$1 dll=$2 runner=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472
+    rm -f "$bin/results.xml"
+    cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll "$bin/"
+    cp "$bin/$dll.config" "$bin/xunit.console.exe.config" 2>/dev/null || true
+    (cd "$bin" && LD_PRELOAD=$out/libkernel32.so LD_LIBRARY_PATH=$out mono xunit.console.exe "$dll" -noappdomain -xml results.xml) || true
+}
+
 case "${1:-}" in
     test)
         build
         display
         broker
-        "$here/.ci/tests" ;;
+        run_tests "$here/001_zhfwpt/tests/bin/Debug/net48" zhfwpt.Tests.dll
+        run_tests "$here/002_Update/tests/bin/Debug/net48" Update.Tests.dll
+        python3 - "$here"/00*/tests/bin/Debug/net48/results.xml <<'PY'
+import sys, xml.etree.ElementTree as ET
+a = [ET.parse(p).getroot().find('assembly') for p in sys.argv[1:]]
+passed, failed = (sum(int(x.get(k)) for x in a) for k in ('passed', 'failed'))
+failed += sum(int(x.get('errors', 0)) for x in a)
+print(f'{passed} passed, {failed} failed')
+sys.exit(1 if failed or len(a) < 2 else 0)
+PY
+        ;;
     start)
         build
         display

@@ -115,8 +115,8 @@ Public Class Update
             Dim newFiles() As String = Directory.GetFiles(updatePath)
             For Each newFile In newFiles
                 Application.DoEvents()
-                File.Delete(curDirectory + newFile.Substring(newFile.LastIndexOf("\")))
-                File.Move(newFile, curDirectory + newFile.Substring(newFile.LastIndexOf("\")))
+                File.Delete(curDirectory + Path.GetFileName(newFile))
+                File.Move(newFile, curDirectory + Path.GetFileName(newFile))
             Next
 
             msgList.Add("更新完成...")

@@ -1,0 +1,55 @@
+using System.Collections.Generic;
+using System.Windows.Forms;
+using AppConfig;
+using Xunit;
+using static zhfwpt.Tests.TestHost;
+
+namespace zhfwpt.Tests
+{
+    /// <summary>Job 1 and 2: start, log-in and what it starts.</summary>
+    public class StartTests
+    {
+        [Fact]
+        public void Start_LogsInAndStartsListenerUpdateCheckAndTimer()
+        {
+            ResetSettings();
+            WriteData();
+            using (FrmService form = new FrmService())
+            {
+                form.Show();
+                Assert.True(PumpUntil(() => Get<object>(form, "mAMQ") != null));
+                Assert.Equal("T0001", AppSettings.ClientId);
+                Assert.Equal("http://127.0.0.1:8095/files/qr.html?queue=T0001", AppSettings.LogDirectory);
+                Assert.Equal("http://127.0.0.1:8095/files/d.html", AppSettings.ServerHost);
+                Assert.Equal("http://127.0.0.1:8095/files/m.html", AppSettings.Password);
+                Assert.Equal(318, Get<DataGridView>(form, "dataGridView1").Height);
+                Assert.True(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
+                Assert.True(Get<Timer>(form, "timerMessage").Enabled);
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadSecond").IsAlive));
+            }
+        }
+
+        [Theory]
+        [InlineData("UNKNOWN", "1", "本机机器码未登记")]
+        [InlineData(MachineCode, "0", "本终端已停用")]
+        public void Start_RefusedLogin_ShowsMessageAndStartsNothing(string code, string valid, string message)
+        {
+            ResetSettings();
+            WriteData(code: code, valid: valid);
+            using (FrmService form = new FrmService())
+            {
+                List<string> boxes = Answering(() =>
+                {
+                    form.Show();
+                    PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive);
+                }, DialogResult.OK);
+                Assert.Single(boxes);
+                Assert.Contains(message, boxes[0]);
+                Assert.Null(Get<object>(form, "mAMQ"));
+                Assert.Equal("", AppSettings.ClientId);
+                Assert.Equal(401, Get<DataGridView>(form, "dataGridView1").Height);
+                Assert.False(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
+            }
+        }
+    }
+}

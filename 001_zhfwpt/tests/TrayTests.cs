@@ -1,0 +1,67 @@
+using System.Diagnostics;
+using System.Windows.Forms;
+using Microsoft.Win32;
+using Xunit;
+using static zhfwpt.Tests.TestHost;
+
+namespace zhfwpt.Tests
+{
+    /// <summary>Jobs 11 and 13: tray menu, hiding to the tray and back, browser emulation value.</summary>
+    public class TrayTests
+    {
+        [Fact]
+        public void TrayMenu_AboutShowsVersion_HotlineSays_ExitAsksFirst()
+        {
+            using (FrmService form = new FrmService())
+            {
+                string version = null;
+                var boxes = Answering(() =>
+                {
+                    Call(form, "tsmAbout_Click", null, null);
+                    Call(form, "tsmLinkUs_Click", null, null);
+                    Call(form, "tsmExit_Click", null, null);
+                }, (f, text) =>
+                {
+                    if (f is FrmAbout)
+                        version = Get<Label>(f, "lblVersion").Text;
+                    return DialogResult.Cancel;
+                });
+                Assert.Equal("当前版本：1.0.2.0", version);
+                Assert.Equal(new[] { ".//s1640", "tel:010-00000000", "确定关闭我帮开票系统？" }, boxes);
+                Assert.False(form.IsDisposed);
+            }
+        }
+
+        [Fact]
+        public void Minimise_HidesToTray_BalloonClickBringsItBack()
+        {
+            ResetSettings();
+            WriteData();
+            using (FrmService form = new FrmService())
+            {
+                form.Show();
+                PumpUntil(() => Get<object>(form, "mAMQ") != null);
+                Call(form, "pictureBoxStand_Click", null, null);
+                Assert.True(PumpUntil(() => !form.Visible));
+                Assert.True(Get<NotifyIcon>(form, "notifyIcon").Visible);
+                Call(form, "notifyIcon_BalloonTipClicked", null, null);
+                Assert.True(form.Visible);
+                Assert.Equal(FormWindowState.Normal, form.WindowState);
+                Assert.False(form.TopMost);
+            }
+        }
+
+        [Fact]
+        public void BrowserEmulation_IsWrittenForThisProgram()
+        {
+            const string key = @"SOFTWARE\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION";
+            using (FrmService form = new FrmService())
+            {
+                Registry.LocalMachine.CreateSubKey(key).Close();
+                form.setIEComp();
+                object mode = Registry.LocalMachine.OpenSubKey(key).GetValue(Process.GetCurrentProcess().ProcessName + ".exe");
+                Assert.Contains(mode, new object[] { 9999, 8888 });
+            }
+        }
+    }
+}

@@ -1,0 +1,102 @@
+Imports System.Text
+
+''' <summary>
+''' The updater's job (14) through its own code: the hand-off file the main program writes, the
+''' downloads into tmp\, the move over the old files, the progress lines, and the error log.
+''' </summary>
+Public Class UpdateTests
+    Implements IDisposable
+
+    Private ReadOnly bin As String = Application.StartupPath
+    Private ReadOnly handOff As String = Path.Combine(bin, "update_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
+
+    Public Sub New()
+        Directory.SetCurrentDirectory(bin)   ' as the updater runs: beside its files
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f As String In {handOff, Path.Combine(bin, "a.txt")}
+            File.Delete(f)
+        Next
+        For Each d As String In {"tmp", "Log"}
+            If Directory.Exists(Path.Combine(bin, d)) Then Directory.Delete(Path.Combine(bin, d), True)
+        Next
+    End Sub
+
+    ''' <summary>Writes today's hand-off file as the main program does: version@url#ver@url#ver.</summary>
+    Private Sub WriteHandOff(ParamArray urls() As String)
+        File.WriteAllText(handOff, "1.0.3.0" & String.Concat(urls.Select(Function(u) "@" & u & "#1.0.3.0")), Encoding.GetEncoding("gb2312"))
+    End Sub
+
+    Private Shared Function Run(form As Global.Update.Update) As List(Of String)
+        Return Answering(Sub() CallPrivate(form, "updateFiles"))
+    End Function
+
+    <Fact>
+    Public Sub UpdateDownloadsEachFileAndPutsItOverTheOldOne()
+        Served("/update/a.txt") = "新版本 a"
+        File.WriteAllText(Path.Combine(bin, "a.txt"), "old")
+        Dim url As String = BaseUrl & "/update/a.txt"
+        WriteHandOff(url)
+        Using form As New Global.Update.Update()
+            Dim boxes As List(Of String) = Run(form)
+            Dim msgs As List(Of String) = GetField(form, "msgList")
+
+            Assert.Empty(boxes)
+            Assert.Equal("新版本 a", File.ReadAllText(Path.Combine(bin, "a.txt")))
+            Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(bin, "tmp")))
+            Assert.Contains("开始下载文件：" & url & "..." & vbCrLf, msgs)
+            Assert.Contains("文件" & url & "下载完成！" & vbCrLf, msgs)
+            Assert.Equal("更新完成...", msgs.Last())
+            Assert.True(GetField(form, "flag"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailedDownloadSaysSoAndDoesNotFinish()
+        Dim url As String = BaseUrl & "/update/missing.txt"
+        WriteHandOff(url)
+        Assert.False(File.Exists(Path.Combine(bin, "我帮开票.exe")))   ' so its Process.Start starts nothing
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", "")                ' nor a shell handler (xdg-open)
+        Using form As New Global.Update.Update()
+            Try
+                Dim boxes As List(Of String) = Run(form)
+                Dim msgs As List(Of String) = GetField(form, "msgList")
+
+                Assert.Equal({"更新失败，即将启动主程序。"}, boxes)
+                Assert.Contains("文件" & url & "下载失败！" & vbCrLf, msgs)
+                Assert.Contains("更新失败！" & vbCrLf, msgs)
+                Assert.DoesNotContain("更新完成...", msgs)
+                Assert.False(GetField(form, "flag"))
+            Finally
+                Environment.SetEnvironmentVariable("PATH", searchPath)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TimerShowsEachQueuedLineOnceInOrder()
+        Using form As New Global.Update.Update()
+            Dim msgs As List(Of String) = GetField(form, "msgList")
+            msgs.Add("one" & vbCrLf)
+            msgs.Add("two" & vbCrLf)
+            CallPrivate(form, "Timer1_Tick", form, EventArgs.Empty)
+            msgs.Add("three" & vbCrLf)
+            CallPrivate(form, "Timer1_Tick", form, EventArgs.Empty)
+            CallPrivate(form, "Timer1_Tick", form, EventArgs.Empty)
+
+            Assert.Equal("one|two|three|", form.tb_info.Text.Replace(vbCrLf, "|").Replace(vbLf, "|"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WriteLogAppendsTheMessageToTodaysLog()
+        Directory.CreateDirectory(Path.Combine(bin, "Log"))
+        Global.Update.Log.writeLog(New InvalidOperationException("下载出错 test"))
+
+        Dim logFile As String = Path.Combine(bin, "Log", "updateLog_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
+        Assert.Contains("下载出错 test", File.ReadAllLines(logFile, Encoding.GetEncoding("gb2312")))
+    End Sub
+
+End Class
