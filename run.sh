@@ -58,7 +58,7 @@ run_tests() {
     rm -f "$bin/results.xml"
     cp "$runner"/xunit.console.exe "$runner"/xunit.runner.*.dll "$bin/"
     cp "$bin/$dll.config" "$bin/xunit.console.exe.config" 2>/dev/null || true
-    (cd "$bin" && LD_PRELOAD=$out/libkernel32.so LD_LIBRARY_PATH=$out mono xunit.console.exe "$dll" -noappdomain -xml results.xml) || true
+    (cd "$bin" && LD_PRELOAD=$out/libkernel32.so LD_LIBRARY_PATH=$out timeout 1200 mono xunit.console.exe "$dll" -noappdomain -xml results.xml) || true
 }
 
 case "${1:-}" in

@@ -156,12 +156,10 @@ namespace zhfwpt.Tests
                 QrTab(form);
                 string png = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".png");
                 Get<SaveFileDialog>(form, "saveFileDialogQrcodeIMG").FileName = png;
-                bool saved = false;
                 Assert.Equal(new[] { "二维码保存成功" }, Answering(() => Call(form, "btnSaveIMG_Click", null, null), (f, text) =>
                 {
-                    if (f.AcceptButton == null || !(f.AcceptButton is Button) || saved)
+                    if (f.GetType().Name == "MessageBoxForm")
                         return DialogResult.OK;
-                    saved = true;
                     f.BeginInvoke((Action)(() => ((Button)f.AcceptButton).PerformClick()));
                     return DialogResult.None;
                 }));

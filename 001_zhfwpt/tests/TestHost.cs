@@ -88,6 +88,9 @@ namespace zhfwpt.Tests
         {
             List<string> seen = new List<string>();
             HashSet<Form> handled = new HashSet<Form>();
+            // A dialog still open after 20 s is cancelled, so a broken job fails its test instead
+            // of hanging the run.
+            DateTime deadline = DateTime.Now.AddSeconds(20);
             System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
             timer.Interval = 50;
             timer.Tick += delegate
@@ -98,7 +101,7 @@ namespace zhfwpt.Tests
                         continue;
                     FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
                     string s = text != null ? (string)text.GetValue(f) : f.Text;
-                    DialogResult r = answer(f, s);
+                    DialogResult r = DateTime.Now < deadline ? answer(f, s) : DialogResult.Cancel;
                     if (r == DialogResult.None)
                         continue;
                     handled.Add(f);

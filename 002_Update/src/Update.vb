@@ -91,7 +91,7 @@ Public Class Update
                             msgList.Add("文件" & newFile & "下载失败！" & vbCrLf)
                             msgList.Add("更新失败！" & vbCrLf)
                             MsgBox("更新失败，即将启动主程序。", , "提示")
-                            Diagnostics.Process.Start(Directory.GetCurrentDirectory() & "\我帮开票.exe")
+                            Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory(), "我帮开票.exe"))
                             Application.Exit()
                             Exit Sub
                         End If
@@ -144,7 +144,7 @@ Public Class Update
             If flag Then
                 Timer1.Stop()
                 MsgBox("更新完成，即将启动主程序...", MsgBoxStyle.OkOnly, "提示")
-                Diagnostics.Process.Start(Directory.GetCurrentDirectory() & "\我帮开票.exe")
+                Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory(), "我帮开票.exe"))
                 Application.Exit()
             End If
 

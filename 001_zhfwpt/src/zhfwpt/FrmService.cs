@@ -327,7 +327,9 @@ namespace zhfwpt
                 }
                 System.Windows.Forms.MessageBox.Show("更新开始", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 // Update.exe is started from the startup folder, then this process exits at once.
-                System.Diagnostics.Process.Start(System.Windows.Forms.Application.StartupPath + "\\Update.exe");
+                // Path.Combine: under Mono a path joined with a backslash starts the program from the
+                // wrong folder, where it finds neither its assemblies nor its config.
+                System.Diagnostics.Process.Start(System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "Update.exe"));
 
                 ExitApp();
             }
