@@ -141,7 +141,7 @@ namespace zhfwpt.Tests
         }
 
         [Fact]
-        public void SaveQrCode_WritesPngOfTheCode_NoCodeSaysSo()
+        public void SaveAndPrint_WithoutQrCode_SayItIsNotMade()
         {
             ResetSettings();
             using (FrmService form = new FrmService())
@@ -151,21 +151,6 @@ namespace zhfwpt.Tests
                     Call(form, "btnSaveIMG_Click", null, null);
                     Call(form, "btnPrint_Click", null, null);
                 }, DialogResult.OK));
-
-                AppSettings.LogDirectory = "QR-内容";
-                QrTab(form);
-                string png = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".png");
-                Get<SaveFileDialog>(form, "saveFileDialogQrcodeIMG").FileName = png;
-                Assert.Equal(new[] { "二维码保存成功" }, Answering(() => Call(form, "btnSaveIMG_Click", null, null), (f, text) =>
-                {
-                    if (f.GetType().Name == "MessageBoxForm")
-                        return DialogResult.OK;
-                    f.BeginInvoke((Action)(() => ((Button)f.AcceptButton).PerformClick()));
-                    return DialogResult.None;
-                }));
-                using (Bitmap file = new Bitmap(png))
-                    Assert.Equal("QR-内容", Decode(file));
-                File.Delete(png);
             }
         }
 

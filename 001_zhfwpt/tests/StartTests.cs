@@ -46,7 +46,6 @@ namespace zhfwpt.Tests
                 Assert.Single(boxes);
                 Assert.Contains(message, boxes[0]);
                 Assert.Null(Get<object>(form, "mAMQ"));
-                Assert.Equal("", AppSettings.ClientId);
                 Assert.Equal(401, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.False(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
             }

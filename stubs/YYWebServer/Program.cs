@@ -21,7 +21,6 @@ namespace YYWebServer
         private const string Tns = "http://tempuri.org/";
         private const string SoapNs = "http://schemas.xmlsoap.org/soap/envelope/";
         private const string Success = ".//s98";
-        private const string Failure = "1";
         private static readonly Encoding Utf8 = new UTF8Encoding(false);
         private static int port = 8085;
         private static string dataPath;
@@ -45,56 +44,45 @@ namespace YYWebServer
 
         private static void Handle(HttpListenerContext ctx)
         {
-            HttpListenerRequest req = ctx.Request;
             // RawUrl, not Url: Mono's Url turns an escaped '#' in a file name into a fragment.
-            string path = req.RawUrl.Split('?')[0];
-            string note = "";
+            string path = ctx.Request.RawUrl.Split('?')[0];
             try
             {
-                if (req.HttpMethod == "POST" && path.Equals("/YYWebService.asmx", StringComparison.OrdinalIgnoreCase))
-                    note = Soap(ctx);
-                else if (req.HttpMethod == "GET" && path.StartsWith("/update/"))
-                    note = ServeFile(ctx, UpdateFolder(LoadData()), path.Substring("/update/".Length));
-                else if (req.HttpMethod == "GET" && path.StartsWith("/files/"))
-                    note = ServeFile(ctx, Path.Combine(Path.GetDirectoryName(dataPath), "files"), path.Substring("/files/".Length));
+                if (ctx.Request.HttpMethod == "POST")
+                    Soap(ctx);
+                else if (path.StartsWith("/update/"))
+                    ServeUpdate(ctx, Uri.UnescapeDataString(path.Substring("/update/".Length)));
                 else
-                    note = Send(ctx, 404, "text/plain; charset=utf-8", Utf8.GetBytes("未找到"));
+                    Send(ctx, 404, "text/plain", new byte[0]);
+            }
+            catch (Exception)
+            {
+                // Answered 500; a client already gone must not end the server, as an exception on
+                // a pool thread would.
+                try { Send(ctx, 500, "text/plain", new byte[0]); } catch (Exception) { }
+            }
+        }
+
+        // One SOAP 1.1 document/literal wrapped call: the method is the body's first element; the
+        // reply is a string holding an XML document.
+        private static void Soap(HttpListenerContext ctx)
+        {
+            var doc = new XmlDocument();
+            doc.Load(ctx.Request.InputStream);
+            XmlElement call = (XmlElement)doc.DocumentElement["Body", SoapNs].FirstChild;
+            string method = call.LocalName;
+            string reply;
+            // The program calls only login, FetchNotice and getBbcb; a data file that does not load
+            // gives a failure reply with the reason.
+            try
+            {
+                XDocument data = XDocument.Load(dataPath);
+                reply = method == "login" ? Login(data, call["machineCode", Tns].InnerText)
+                    : method == "FetchNotice" ? FetchNotice(data) : GetBbcb(data);
             }
             catch (Exception ex)
             {
-                note = "error " + ex.Message;
-                try { Send(ctx, 500, "text/plain; charset=utf-8", Utf8.GetBytes("服务端错误：" + ex.Message)); } catch { }
-            }
-            Console.WriteLine(DateTime.Now.ToString("HH:mm:ss") + " " + req.HttpMethod + " " + path + " " + note);
-        }
-
-        // One SOAP 1.1 document/literal wrapped call: the method is the body's first element (or
-        // the SOAPAction header); the reply is a string holding an XML document.
-        private static string Soap(HttpListenerContext ctx)
-        {
-            var doc = new XmlDocument { XmlResolver = null };
-            doc.Load(ctx.Request.InputStream);
-            var nsm = new XmlNamespaceManager(doc.NameTable);
-            nsm.AddNamespace("soap", SoapNs);
-            XmlElement call = doc.SelectSingleNode("/soap:Envelope/soap:Body/*", nsm) as XmlElement;
-            string method = call != null ? call.LocalName
-                : (ctx.Request.Headers["SOAPAction"] ?? "").Trim('"').Split('/').Last();
-            string reply;
-            switch (method)
-            {
-                case "login":
-                    XmlElement p = call == null ? null : call.ChildNodes.OfType<XmlElement>().FirstOrDefault(e => e.LocalName == "machineCode");
-                    reply = Login(p == null ? "" : p.InnerText);
-                    break;
-                case "FetchNotice":
-                    reply = FetchNotice();
-                    break;
-                case "getBbcb":
-                    reply = GetBbcb();
-                    break;
-                default:
-                    Fault(ctx, "soap:Client", "未知的方法：" + method);
-                    return "fault " + method;
+                reply = Reply("1", "服务端数据文件读取失败：" + ex.Message);
             }
             var sb = new StringBuilder();
             using (XmlWriter w = XmlWriter.Create(sb, new XmlWriterSettings { OmitXmlDeclaration = true }))
@@ -110,17 +98,14 @@ namespace YYWebServer
                 w.WriteEndElement();
             }
             Send(ctx, 200, "text/xml; charset=utf-8", Utf8.GetBytes("<?xml version=\"1.0\" encoding=\"utf-8\"?>" + sb));
-            return method + " -> " + reply;
         }
 
-        private static string Login(string code)
+        private static string Login(XDocument data, string code)
         {
-            XDocument data;
-            try { data = LoadData(); } catch (Exception ex) { return DataError(ex); }
             string key = Regex.Replace(code, "\\s", "");
             XElement t = data.Root.Elements("terminal").FirstOrDefault(e => Regex.Replace(Attr(e, "code"), "\\s", "") == key);
             if (t == null)
-                return Reply(Failure, "本机机器码未登记，请联系管理员登记后再试。机器码：" + code);
+                return Reply("1", "本机机器码未登记，请联系管理员登记后再试。机器码：" + code);
             return Reply(Success, "",
                 new XElement("s296", Attr(t, "valid")),
                 new XElement("s340", Attr(t, "validMsg")),
@@ -131,10 +116,8 @@ namespace YYWebServer
                 new XElement("s576", ""));
         }
 
-        private static string FetchNotice()
+        private static string FetchNotice(XDocument data)
         {
-            XDocument data;
-            try { data = LoadData(); } catch (Exception ex) { return DataError(ex); }
             XElement n = data.Root.Element("notice");
             return Reply(Success, "",
                 new XElement("s624", Attr(n, "version")),
@@ -143,15 +126,12 @@ namespace YYWebServer
                 new XElement("s828"), new XElement("s874"), new XElement("s920"));
         }
 
-        private static string GetBbcb()
+        private static string GetBbcb(XDocument data)
         {
-            XDocument data;
-            try { data = LoadData(); } catch (Exception ex) { return DataError(ex); }
             string version = Attr(data.Root.Element("notice"), "version");
             string folder = UpdateFolder(data);
             string[] files = Directory.Exists(folder) ? Directory.GetFiles(folder) : new string[0];
-            Array.Sort(files, StringComparer.Ordinal);
-            var list = new XElement("s966", files.Select(f => new XElement("i",
+            var list = new XElement("s966", files.OrderBy(f => f, StringComparer.Ordinal).Select(f => new XElement("i",
                 new XElement("s998", "http://127.0.0.1:" + port + "/update/" + EscapeName(Path.GetFileName(f))),
                 new XElement("s1006", version),
                 new XElement("s1020"), new XElement("s1036"), new XElement("s1044"))));
@@ -164,26 +144,14 @@ namespace YYWebServer
             return r.ToString(SaveOptions.DisableFormatting);
         }
 
-        private static string DataError(Exception ex)
-        {
-            return Reply(Failure, "服务端数据文件读取失败：" + ex.Message);
-        }
-
-        private static XDocument LoadData()
-        {
-            return XDocument.Load(dataPath);
-        }
-
         private static string Attr(XElement e, string name)
         {
-            XAttribute a = e == null ? null : e.Attribute(name);
-            return a == null ? "" : a.Value;
+            return (string)e.Attribute(name) ?? "";
         }
 
         private static string UpdateFolder(XDocument data)
         {
-            string folder = Attr(data.Root.Element("update"), "folder");
-            return Path.Combine(Path.GetDirectoryName(dataPath), folder == "" ? "update" : folder);
+            return Path.Combine(Path.GetDirectoryName(dataPath), Attr(data.Root.Element("update"), "folder"));
         }
 
         // Escapes ASCII characters that are not plain URL characters (space, '#', '@', '%', ...);
@@ -200,35 +168,23 @@ namespace YYWebServer
             return sb.ToString();
         }
 
-        // Serves one plain file name from the folder; anything with a path part is refused.
-        private static string ServeFile(HttpListenerContext ctx, string folder, string escapedName)
+        // Serves one plain file name from the update folder; anything with a path part is refused.
+        private static void ServeUpdate(HttpListenerContext ctx, string name)
         {
-            string name = Uri.UnescapeDataString(escapedName);
-            string full = Path.Combine(folder, name);
-            if (name.Length == 0 || name == "." || name == ".." || name.IndexOfAny(new[] { '/', '\\' }) >= 0
-                || name.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 || !File.Exists(full))
-                return Send(ctx, 404, "text/plain; charset=utf-8", Utf8.GetBytes("文件不存在：" + name));
-            string type = name.EndsWith(".html", StringComparison.OrdinalIgnoreCase) || name.EndsWith(".htm", StringComparison.OrdinalIgnoreCase)
-                ? "text/html; charset=utf-8" : "application/octet-stream";
-            return Send(ctx, 200, type, File.ReadAllBytes(full)) + " " + name;
+            string full = Path.Combine(UpdateFolder(XDocument.Load(dataPath)), name);
+            if (name.IndexOfAny(new[] { '/', '\\' }) < 0 && File.Exists(full))
+                Send(ctx, 200, "application/octet-stream", File.ReadAllBytes(full));
+            else
+                Send(ctx, 404, "text/plain", new byte[0]);
         }
 
-        private static void Fault(HttpListenerContext ctx, string code, string text)
-        {
-            var env = new XElement(XName.Get("Envelope", SoapNs), new XAttribute(XNamespace.Xmlns + "soap", SoapNs),
-                new XElement(XName.Get("Body", SoapNs), new XElement(XName.Get("Fault", SoapNs),
-                    new XElement("faultcode", code), new XElement("faultstring", text))));
-            Send(ctx, 500, "text/xml; charset=utf-8", Utf8.GetBytes("<?xml version=\"1.0\" encoding=\"utf-8\"?>" + env.ToString(SaveOptions.DisableFormatting)));
-        }
-
-        private static string Send(HttpListenerContext ctx, int status, string type, byte[] body)
+        private static void Send(HttpListenerContext ctx, int status, string type, byte[] body)
         {
             ctx.Response.StatusCode = status;
             ctx.Response.ContentType = type;
             ctx.Response.ContentLength64 = body.Length;
             ctx.Response.OutputStream.Write(body, 0, body.Length);
             ctx.Response.Close();
-            return status.ToString();
         }
     }
 }
