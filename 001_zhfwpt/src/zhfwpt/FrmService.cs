@@ -786,6 +786,13 @@ namespace zhfwpt
 
         private void ExitApp()
         {
+            // From another thread the whole call goes to the form's own thread: under Mono, hiding
+            // the form from another thread waits for good.
+            if (this.InvokeRequired)
+            {
+                this.Invoke(new MethodInvoker(ExitApp));
+                return;
+            }
 
             try
             {
