@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
+using System.Text;
 using System.Windows.Forms;
 using AppConfig;
 using XmlParsers;
@@ -87,18 +88,18 @@ namespace zhfwpt.Tests
         public void UpdateFileList_IsWrittenInTheUpdatersForm()
         {
             WriteData(version: "1.0.3.0");
-            File.WriteAllText(Path.Combine(UpdateFolder, "a.txt"), "new");
+            File.WriteAllText(Path.Combine(UpdateFolder, "说明.txt"), "new");
             try
             {
                 FileListResponse list = ResponseParser.ParseItemListResponse(new zhfwpt.cc.vicp.welreza.YYWebService().getBbcb());
                 Dictionary<string, string> files = list.GetItems().ToDictionary(i => i.GetName(), i => i.GetValue());
                 using (FrmService form = new FrmService())
                     Assert.True((bool)Call(form, "sendBbxx", "1.0.3.0", files));
-                Assert.Equal("1.0.3.0@http://127.0.0.1:8095/update/a.txt#1.0.3.0", File.ReadAllText(HandOffFile()));
+                Assert.Equal("1.0.3.0@http://127.0.0.1:8095/update/说明.txt#1.0.3.0", File.ReadAllText(HandOffFile(), Encoding.GetEncoding("gb2312")));
             }
             finally
             {
-                File.Delete(Path.Combine(UpdateFolder, "a.txt"));
+                File.Delete(Path.Combine(UpdateFolder, "说明.txt"));
                 File.Delete(HandOffFile());
                 WriteData();
             }

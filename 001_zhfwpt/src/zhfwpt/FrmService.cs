@@ -354,8 +354,8 @@ namespace zhfwpt
             System.IO.StreamWriter sw = null;
             try
             {
-                // The updater reads today's file of this name. FileMode.Create overwrites an
-                // earlier file of the same day.
+                // The updater reads today's file of this name, as gb2312. FileMode.Create
+                // overwrites an earlier file of the same day.
                 string fileName = System.Windows.Forms.Application.StartupPath + "\\update_"
                                     + DateTime.Now.ToString("yyyy-MM-dd") + ".log";
 
@@ -369,7 +369,7 @@ namespace zhfwpt
                 }
                 txt = txt.Substring(0, txt.Length - 1);
                 fs = new System.IO.FileStream(fileName, System.IO.FileMode.Create);
-                sw = new System.IO.StreamWriter(fs);
+                sw = new System.IO.StreamWriter(fs, System.Text.Encoding.GetEncoding("gb2312"));
                 sw.Write(txt);
 
                 sw.Flush();
