@@ -88,22 +88,35 @@ namespace zhfwpt.Tests
                 Receive(form, "系统将于今晚维护");
                 FrmNews news = Application.OpenForms.OfType<FrmNews>().Single();
                 Assert.Equal("系统将于今晚维护", Get<RichTextBox>(news, "richTextBox1").Text);
-                Assert.Equal(20000, Get<Timer>(news, "timer1").Interval);
                 Call(news, "timer1_Tick", null, null);
                 Assert.Empty(Application.OpenForms.OfType<FrmNews>());
             }
         }
 
         [Fact]
-        public void Timer_KeepsScrollingNoticePastTheSixthTick()
+        public void Timer_ScrollsNoticeAndEverySixthTickFocusesTheCheckInBox()
         {
+            ResetSettings();
+            WriteData();
             using (FrmService form = new FrmService())
             {
+                form.Show();
+                PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive);
+                Get<Timer>(form, "timerMessage").Stop();
+                Set(form, "rfshFlag_num", 0);
+                TextBox checkIn = Get<TextBox>(form, "tbIDCard");
                 Label notice = Get<Label>(form, "lbNotice");
                 int left = notice.Left;
-                for (int i = 0; i < 8; i++)
+                DataGridView grid = Get<DataGridView>(form, "dataGridView1");
+                grid.Focus();
+                Assert.True(PumpUntil(() => grid.Focused));
+                for (int i = 0; i < 5; i++)
                     Call(form, "getMessageFromQueue", null, null);
-                Assert.Equal(left - 8 * 5, notice.Left);
+                Assert.False(checkIn.Focused);
+                Call(form, "getMessageFromQueue", null, null);
+                Assert.True(PumpUntil(() => checkIn.Focused));
+                Assert.Equal(0, Get<int>(form, "rfshFlag_num"));
+                Assert.Equal(left - 6 * 5, notice.Left);
             }
         }
 

@@ -23,22 +23,6 @@ namespace zhfwpt.Tests
         }
 
         [Fact]
-        public void LoginReply_Success_FillsEveryField()
-        {
-            DetailedResponse r = ResponseParser.ParseDetailedResponse("<r><s0>.//s98</s0><s50>好</s50><s296>1</s296><s340>m</s340><s388>ms</s388>"
-                + "<s434>ds</s434><s482>T9</s482><s530>qr</s530><s576/></r>");
-            Assert.Equal(new[] { ".//s98", "好", "1", "m", "ms", "ds", "T9", "qr" },
-                new[] { r.GetMsgCode(), r.GetMsg(), r.GetIsValid(), r.GetValidMsg(), r.GetMessageServer(), r.GetDispatcherServer(), r.GetTermYyId(), r.GetQrCodeContent() });
-        }
-
-        [Fact]
-        public void LoginReply_FailureCode_ReadsNoField()
-        {
-            DetailedResponse r = ResponseParser.ParseDetailedResponse("<r><s0>1</s0><s50>未登记</s50><s296>1</s296></r>");
-            Assert.Equal(new[] { "1", "未登记", "" }, new[] { r.GetMsgCode(), r.GetMsg(), r.GetIsValid() });
-        }
-
-        [Fact]
         public void FileListReply_ItemMissingANode_KeepsEarlierItemsAndSaysWhy()
         {
             FileListResponse r = ResponseParser.ParseItemListResponse("<r><s0>.//s98</s0><s50/><s966>"

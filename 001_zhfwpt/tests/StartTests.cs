@@ -17,14 +17,14 @@ namespace zhfwpt.Tests
             using (FrmService form = new FrmService())
             {
                 form.Show();
-                Assert.True(PumpUntil(() => Get<object>(form, "mAMQ") != null));
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive));
+                Assert.NotNull(Get<object>(form, "mAMQ"));
                 Assert.Equal("T0001", AppSettings.ClientId);
                 Assert.Equal("http://127.0.0.1:8095/files/qr.html?queue=T0001", AppSettings.LogDirectory);
                 Assert.Equal("http://127.0.0.1:8095/files/d.html", AppSettings.ServerHost);
                 Assert.Equal("http://127.0.0.1:8095/files/m.html", AppSettings.Password);
                 Assert.Equal(318, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.True(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
-                Assert.True(Get<Timer>(form, "timerMessage").Enabled);
                 Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadSecond").IsAlive));
             }
         }

@@ -60,7 +60,7 @@ namespace zhfwpt.Tests
                 Registry.LocalMachine.CreateSubKey(key).Close();
                 form.setIEComp();
                 object mode = Registry.LocalMachine.OpenSubKey(key).GetValue(Process.GetCurrentProcess().ProcessName + ".exe");
-                Assert.Contains(mode, new object[] { 9999, 8888 });
+                Assert.Equal(8888, mode);
             }
         }
     }

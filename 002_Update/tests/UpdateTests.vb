@@ -56,6 +56,7 @@ Public Class UpdateTests
     Public Sub FailedDownloadSaysSoAndDoesNotFinish()
         Dim url As String = BaseUrl & "/update/missing.txt"
         WriteHandOff(url)
+        Directory.CreateDirectory(Path.Combine(bin, "Log"))
         Assert.False(File.Exists(Path.Combine(bin, "我帮开票.exe")))   ' so its Process.Start starts nothing
         Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
         Environment.SetEnvironmentVariable("PATH", "")                ' nor a shell handler (xdg-open)
@@ -69,6 +70,8 @@ Public Class UpdateTests
                 Assert.Contains("更新失败！" & vbCrLf, msgs)
                 Assert.DoesNotContain("更新完成...", msgs)
                 Assert.False(GetField(form, "flag"))
+                Dim logFile As String = Path.Combine(bin, "Log", "updateLog_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
+                Assert.Contains("(404)", File.ReadAllText(logFile, Encoding.GetEncoding("gb2312")))
             Finally
                 Environment.SetEnvironmentVariable("PATH", searchPath)
             End Try
@@ -88,15 +91,6 @@ Public Class UpdateTests
 
             Assert.Equal("one|two|three|", form.tb_info.Text.Replace(vbCrLf, "|").Replace(vbLf, "|"))
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub WriteLogAppendsTheMessageToTodaysLog()
-        Directory.CreateDirectory(Path.Combine(bin, "Log"))
-        Global.Update.Log.writeLog(New InvalidOperationException("下载出错 test"))
-
-        Dim logFile As String = Path.Combine(bin, "Log", "updateLog_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
-        Assert.Contains("下载出错 test", File.ReadAllLines(logFile, Encoding.GetEncoding("gb2312")))
     End Sub
 
 End Class

@@ -9,7 +9,6 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Text;
-using System.Text.RegularExpressions;
 using System.Threading;
 using System.Xml;
 using System.Xml.Linq;
@@ -102,8 +101,7 @@ namespace YYWebServer
 
         private static string Login(XDocument data, string code)
         {
-            string key = Regex.Replace(code, "\\s", "");
-            XElement t = data.Root.Elements("terminal").FirstOrDefault(e => Regex.Replace(Attr(e, "code"), "\\s", "") == key);
+            XElement t = data.Root.Elements("terminal").FirstOrDefault(e => Attr(e, "code") == code);
             if (t == null)
                 return Reply("1", "本机机器码未登记，请联系管理员登记后再试。机器码：" + code);
             return Reply(Success, "",
@@ -168,11 +166,11 @@ namespace YYWebServer
             return sb.ToString();
         }
 
-        // Serves one plain file name from the update folder; anything with a path part is refused.
+        // Serves one file of the update folder by name.
         private static void ServeUpdate(HttpListenerContext ctx, string name)
         {
             string full = Path.Combine(UpdateFolder(XDocument.Load(dataPath)), name);
-            if (name.IndexOfAny(new[] { '/', '\\' }) < 0 && File.Exists(full))
+            if (File.Exists(full))
                 Send(ctx, 200, "application/octet-stream", File.ReadAllBytes(full));
             else
                 Send(ctx, 404, "text/plain", new byte[0]);

@@ -14,12 +14,11 @@
  * Window and process calls (AnimateWindow, ReleaseCapture, SendMessage,
  * SetProcessWorkingSetSize, GetCurrentProcess) do nothing and report success.
  *
- * INI calls (GetPrivateProfileString[A], WritePrivateProfileString[A],
- * GetPrivateProfileSectionA) really read and write the file. Strings are byte
+ * INI calls (GetPrivateProfileString, WritePrivateProfileString, which
+ * ClsIniUtil calls) really read and write the file. Strings are byte
  * strings (Mono hands them over as UTF-8). Section and key names compare
  * case-insensitively (ASCII), blanks around names and values are trimmed,
- * lines starting with ';' are comments for key look-up (GetPrivateProfileSectionA
- * hands every non-blank line back, as Windows does), '\' in a path is '/'.
+ * lines starting with ';' are comments, '\' in a path is '/'.
  * A path with no folder is taken from the working folder (Windows would use
  * its own Windows folder). New files get CRLF lines, as Windows writes them;
  * an existing file keeps its own line ends.
@@ -123,8 +122,8 @@ static const char *find_key(const char *p, const char *end, const char *key, spa
     return NULL;
 }
 
-int GetPrivateProfileStringA(const char *section, const char *key, const char *def,
-                             char *buf, int size, const char *file)
+int GetPrivateProfileString(const char *section, const char *key, const char *def,
+                            char *buf, int size, const char *file)
 {
     char *text = load(file);
     const char *start, *end, *next;
@@ -142,40 +141,10 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     return n;
 }
 
-int GetPrivateProfileString(const char *section, const char *key, const char *def,
-                            char *buf, int size, const char *file)
-{
-    return GetPrivateProfileStringA(section, key, def, buf, size, file);
-}
-
-/* key=value\0key=value\0\0 for every non-blank line of the section, as far as it fits. */
-int GetPrivateProfileSectionA(const char *section, char *buf, int size, const char *file)
-{
-    char *text = load(file);
-    const char *p, *e, *eq, *end;
-    span k, v;
-    int n = 0;
-
-    if (text && (p = find_section(text, section, &end))) {
-        for (; p < end; p = e) {
-            e = next_line(p, end);
-            eq = memchr(p, '=', e - p);
-            k = trim(p, eq ? eq : e);
-            v = trim(eq ? eq + 1 : e, e);
-            if (!eq && !k.n) continue;
-            if (n + k.n + v.n + 3 > size) break;
-            n += sprintf(buf + n, "%.*s%s%.*s", k.n, k.p, eq ? "=" : "", v.n, v.p) + 1;
-        }
-    }
-    buf[n] = 0;
-    free(text);
-    return n;
-}
-
 /* Creates the file, section or key, or replaces the key's line, keeping every other line.
    Nonzero on success. */
-long WritePrivateProfileStringA(const char *section, const char *key, const char *value,
-                                const char *file)
+long WritePrivateProfileString(const char *section, const char *key, const char *value,
+                               const char *file)
 {
     char *text = load(file), path[4096];
     const char *start, *end, *line, *at, *rest;
@@ -198,10 +167,4 @@ long WritePrivateProfileStringA(const char *section, const char *key, const char
     }
     free(text);
     return ok;
-}
-
-long WritePrivateProfileString(const char *section, const char *key, const char *value,
-                               const char *file)
-{
-    return WritePrivateProfileStringA(section, key, value, file);
 }
