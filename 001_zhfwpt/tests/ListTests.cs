@@ -125,13 +125,16 @@ namespace zhfwpt.Tests
                     new DataGridViewCellMouseEventArgs(1, 1, 0, 0, new MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))), (f, text) =>
                 {
                     if (shown == null)
+                    {
+                        MessageTests.Receive(form, "王五|3|4|5");   // a check-in arrives while the details are open
                         Click(f, "btnOk");
+                    }
                     shown = Labels(f);
                     return DialogResult.None;
                 });
                 Assert.Equal(new[] { "姓名：张三", "证件号码：110", "业务时间：2026-12-15 10:00", "业务名称：发票代开" }, shown);
-                Assert.Equal(Constant.NULLCHAR, Grid(form).Rows[1].Cells["Col_Esult"].Value);
-                Assert.Equal("已签到", Grid(form).Rows[0].Cells["Col_Esult"].Value);
+                Assert.Equal(new object[] { "王五", "李四", "张三" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_ywsLsh"].Value));
+                Assert.Equal(new object[] { "已签到", "已签到", Constant.NULLCHAR }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Esult"].Value));
             }
         }
 

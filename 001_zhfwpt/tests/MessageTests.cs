@@ -47,7 +47,7 @@ namespace zhfwpt.Tests
             }
         }
 
-        static void Receive(FrmService form, string message)
+        internal static void Receive(FrmService form, string message)
         {
             Get<Queue<string>>(form, "queue").Enqueue(message);
             Call(form, "getReceiveMsgByMq");

@@ -131,6 +131,11 @@ namespace zhfwpt.Tests
             ResetSettings();
             using (FrmService form = new FrmService())
             {
+                // No log-in is running or gave QR content: the tab returns with no code. (Were it
+                // to wait, the content set 2 s later would end the wait and fail the test.)
+                using (new System.Threading.Timer(delegate { AppSettings.LogDirectory = "late"; }, null, 2000, -1))
+                    QrTab(form);
+                Assert.Null(Get<PictureBox>(form, "pictureBoxQrCode").Image);
                 Assert.Equal(new[] { "二维码未生成", "二维码未生成" }, Answering(() =>
                 {
                     Call(form, "btnSaveIMG_Click", null, null);

@@ -26,6 +26,15 @@ namespace zhfwpt.Tests
                 Assert.Equal(318, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.True(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
                 Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadSecond").IsAlive));
+
+                // The 12-hour refresh logs in again on the form's thread, where it may change controls.
+                System.Timers.Timer refresh = Get<System.Timers.Timer>(form, "dataTimer");
+                bool? offThread = null;
+                refresh.Elapsed += delegate { offThread = form.InvokeRequired; };
+                refresh.AutoReset = false;
+                refresh.Interval = 100;
+                Assert.True(PumpUntil(() => offThread.HasValue));
+                Assert.False(offThread);
             }
         }
 

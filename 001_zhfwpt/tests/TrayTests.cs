@@ -48,6 +48,8 @@ namespace zhfwpt.Tests
                 Assert.True(form.Visible);
                 Assert.Equal(FormWindowState.Normal, form.WindowState);
                 Assert.False(form.TopMost);
+                // Under Mono hiding and showing load the form anew, and each load logs in again.
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive));
             }
         }
 

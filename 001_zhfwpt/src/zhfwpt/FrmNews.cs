@@ -18,13 +18,12 @@ namespace zhfwpt {
             try {
                 richTextBox1.Text = message;
                 Rectangle workingArea = Screen.PrimaryScreen.WorkingArea;
-                Size size = workingArea.Size;
-                // Keeps a 5-pixel gap from the right and bottom edges; e.g. a 1920-wide working
-                // area and a 300-wide form give x = 1615.
-                int x = size.Width - base.Width - 5;
-                int y = (Screen.PrimaryScreen.WorkingArea.Size.Height - base.Height) - 5;
+                // Keeps a 5-pixel gap from the working area's right and bottom edges, wherever the
+                // taskbar is; e.g. a 1920-wide working area from 0 and a 300-wide form give x = 1615.
+                int x = workingArea.Right - base.Width - 5;
+                int y = (Screen.PrimaryScreen.WorkingArea.Bottom - base.Height) - 5;
                 Point screenPos = new Point(x, y);
-                // The result is discarded, so Location keeps the raw working-area coordinates.
+                // The result is discarded; x and y are already screen coordinates.
                 base.PointToScreen(screenPos);
                 // Manual start position is needed or Windows ignores the Location set next.
                 this.StartPosition = FormStartPosition.Manual;

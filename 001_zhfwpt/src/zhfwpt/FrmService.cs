@@ -45,19 +45,21 @@ namespace zhfwpt
         public const int HTCAPTION = 0x0002;
 
         /// <summary>
-        /// 1000 × 60 × 60 × 12 = 43,200,000 ms. UpdateData runs on a thread-pool thread, not the UI
-        /// thread.
+        /// 1000 × 60 × 60 × 12 = 43,200,000 ms. Firstprocess hands UpdateData to the form's thread
+        /// (SynchronizingObject), since GetQrCode changes the QR picture and the browser.
         /// </summary>
         System.Timers.Timer dataTimer = new System.Timers.Timer(1000 * 60 * 60 * 12); // 12小时自动刷新一次数据
 
         private System.Threading.Thread threadFirst;   // 启动程序的第一次启动的线程
         private System.Threading.Thread threadSecond;  // 检查版本更新的线程
+        private System.Threading.SynchronizationContext uiContext;  // the form's thread: Firstprocess changes controls through it
 
         /// <summary>
-        /// Row picked by double-click or search. UpdateIEState later writes into this row, and -1
-        /// means none has been picked yet.
+        /// Row picked by double-click or search. UpdateIEState later writes into this row, and null
+        /// means none has been picked yet. The row itself is kept, so check-ins inserted above it
+        /// while FrmInfo is open do not move the mark to another row.
         /// </summary>
-        private Int32 indexRow = -1; // 当前数据集下标
+        private DataGridViewRow indexRow = null; // 当前数据行
         private bool QrCodeState = false; // 二维码创建完成状态
         private bool rfshFlag = false; // 右键菜单打开状态
         private int flashtimes = 0; // 网页提示信息滚动计数
@@ -151,14 +153,14 @@ namespace zhfwpt
             #region 窗体移动到右下角
             try
             {
-                // Turns off cross-thread checks for all controls. Firstprocess, CreatQr and the
-                // 12-hour timer run off the UI thread and still touch controls directly.
+                // Turns off cross-thread checks for all controls. Firstprocess and CreatQr run off
+                // the UI thread; what they do to controls is handed to the form's thread.
                 Control.CheckForIllegalCrossThreadCalls = false;  // 跨线程访问控件
                 // Places the form 5 px in from the bottom-right corner of the primary screen's
                 // working area. For example, a 1920×1040 working area and the 337×475 client gives
                 // about (1578, 560), a little less once borders are added.
-                int x = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Size.Width - this.Width - 5;
-                int y = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Size.Height - this.Height - 5;
+                int x = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Right - this.Width - 5;
+                int y = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Bottom - this.Height - 5;
                 System.Drawing.Point p = new System.Drawing.Point(x, y);
                 this.PointToScreen(p);
                 // The designer's CenterScreen would override the Location set next.
@@ -239,6 +241,7 @@ namespace zhfwpt
                 dataGridView1.DefaultCellStyle.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft;
                 log.Info("从业务接口获取WebService参数：" + AppSettings.AppVersion);
                 // Login and setup run on threadFirst so the web-service calls do not hold up Load.
+                uiContext = SynchronizationContext.Current;
                 threadFirst = new Thread(Firstprocess);
                 threadFirst.Start();
 
@@ -891,7 +894,7 @@ namespace zhfwpt
                 string id = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_id"].Value;
 
                 // Saved so the callback given to FrmInfo can mark this row's status.
-                indexRow = e.RowIndex;
+                indexRow = dataGridView1.Rows[e.RowIndex];
                 ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateIEState);
                 FrmInfo frm = new FrmInfo(ywsLsh,
                                          bizName,
@@ -1058,10 +1061,14 @@ namespace zhfwpt
                 if (tabControl.SelectedTab.Name == "tabPage1")
                 {
                     this.btnPrint.Focus();
-                    // Spins, pumping messages every 100 ms, until login supplies QR content. If
-                    // none ever arrives, this handler never returns.
+                    // Pumps messages every 100 ms while the login at start runs. A login that ended
+                    // without QR content leaves the tab without a code.
                     while (AppSettings.LogDirectory.Trim().Length == 0)
                     {
+                        if (threadFirst == null || !threadFirst.IsAlive)
+                        {
+                            return;
+                        }
                         Application.DoEvents();
                         System.Threading.Thread.Sleep(100);
                     }
@@ -1452,7 +1459,7 @@ namespace zhfwpt
                         string strReturnYwlx = (string)dataGridView1.Rows[n].Cells["Col_bizName"].Value;
                         string strReturnRq = (string)dataGridView1.Rows[n].Cells["Col_bizDate"].Value;
                         string id = (string)dataGridView1.Rows[n].Cells["Col_id"].Value;
-                        indexRow = n;
+                        indexRow = dataGridView1.Rows[n];
 
                         ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateIEState);
                         FrmInfo frm = new FrmInfo(strReturnLsh,
@@ -1578,7 +1585,7 @@ namespace zhfwpt
                 if (loginInfo.GetMessageServer().Trim().Length != 0)
                 {
                     AppSettings.Password = loginInfo.GetMessageServer();
-                    dataGridView1.Height = 318;
+                    uiContext.Send(delegate { dataGridView1.Height = 318; }, null);
                 }
                 //更新二维码服务端接口地址
                 if (loginInfo.GetDispatcherServer().Trim().Length != 0)
@@ -1624,12 +1631,15 @@ namespace zhfwpt
             try
             {
                 // The emulation value is written before the first Navigate so the page opens in
-                // the chosen mode.
-                setIEComp();
+                // the chosen mode. The browser is driven from the form's own thread.
+                uiContext.Send(delegate
+                {
+                    setIEComp();
 
-                SetRegistry(ieBrowser);
+                    SetRegistry(ieBrowser);
 
-                ieBrowser.Navigate(AppSettings.Password);
+                    ieBrowser.Navigate(AppSettings.Password);
+                }, null);
 
             }
             catch (Exception ex)
@@ -1668,6 +1678,7 @@ namespace zhfwpt
             {
                 // The handler is attached only here, so the timer runs only after a successful
                 // login.
+                dataTimer.SynchronizingObject = this;
                 dataTimer.Elapsed += new System.Timers.ElapsedEventHandler(UpdateData);
                 dataTimer.Enabled = true;
                 dataTimer.Start();
@@ -1689,9 +1700,8 @@ namespace zhfwpt
         {
             try
             {
-                // indexRow is -1 until a row has been opened. The out-of-range error is then
-                // swallowed, and so is a row index left stale by deletions.
-                dataGridView1.Rows[indexRow].Cells["Col_Esult"].Value = Constant.NULLCHAR;
+                // indexRow is null until a row has been opened. The error is then swallowed.
+                indexRow.Cells["Col_Esult"].Value = Constant.NULLCHAR;
             }
             catch (Exception)
             {
