@@ -1,6 +1,6 @@
 Public Class Log
 
-    Private Shared instance As Log = Nothing
+    Private Shared instance As Log = New Log
 
     Sub New()
     End Sub

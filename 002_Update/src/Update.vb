@@ -69,6 +69,10 @@ Public Class Update
             updateList = str.Split("@"c)
             If updateList.Length < 2 Then
                 msgList.Add("无可更新文件！" + vbCrLf)
+                MsgBox("更新失败，即将启动主程序。", , "提示")
+                Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory(), "我帮开票.exe"))
+                Application.Exit()
+                Exit Sub
             End If
 
             currentVersion = updateList(0)
@@ -108,6 +112,7 @@ Public Class Update
                 Dim myProcess As Process
                 myProcess = Process.GetProcessById(proc.Id)
                 myProcess.Kill()
+                myProcess.WaitForExit()
             Next
 
             Threading.Thread.Sleep(500)
@@ -124,6 +129,9 @@ Public Class Update
 
         Catch ex As Exception
             Log.writeLog(ex)
+            msgList.Add("更新失败！" & vbCrLf)
+            MsgBox("更新失败，请手动启动主程序！", MsgBoxStyle.OkOnly, "提示")
+            Application.Exit()
         End Try
 
         reader = Nothing

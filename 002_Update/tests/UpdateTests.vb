@@ -15,7 +15,7 @@ Public Class UpdateTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f As String In {handOff, Path.Combine(bin, "a.txt")}
+        For Each f As String In {handOff, Path.Combine(bin, "a.txt"), Path.Combine(bin, "started.txt")}
             File.Delete(f)
         Next
         For Each d As String In {"tmp", "Log"}
@@ -52,29 +52,47 @@ Public Class UpdateTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub FailedDownloadSaysSoAndDoesNotFinish()
-        Dim url As String = BaseUrl & "/update/missing.txt"
-        WriteHandOff(url)
+    ''' <summary>No hand-off file, or a download that fails: each says so and starts the old program.</summary>
+    <Theory>
+    <InlineData(Nothing, "无可更新文件！", Nothing)>
+    <InlineData("missing.txt", "missing.txt下载失败！", "(404)")>
+    Public Sub FailedUpdateSaysSoAndStartsTheOldProgram(listed As String, said As String, logged As String)
+        If listed IsNot Nothing Then WriteHandOff(BaseUrl & "/update/" & listed)
         Directory.CreateDirectory(Path.Combine(bin, "Log"))
-        Assert.False(File.Exists(Path.Combine(bin, "我帮开票.exe")))   ' so its Process.Start starts nothing
-        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", "")                ' nor a shell handler (xdg-open)
         Using form As New Global.Update.Update()
-            Try
-                Dim boxes As List(Of String) = Run(form)
-                Dim msgs As List(Of String) = GetField(form, "msgList")
+            Dim boxes As List(Of String) = Run(form)
+            Dim msgs As List(Of String) = GetField(form, "msgList")
 
-                Assert.Equal({"更新失败，即将启动主程序。"}, boxes)
-                Assert.Contains("文件" & url & "下载失败！" & vbCrLf, msgs)
-                Assert.Contains("更新失败！" & vbCrLf, msgs)
-                Assert.DoesNotContain("更新完成...", msgs)
-                Assert.False(GetField(form, "flag"))
+            Assert.Equal({"更新失败，即将启动主程序。"}, boxes)
+            Assert.Contains(msgs, Function(m) m.EndsWith(said & vbCrLf))
+            If listed IsNot Nothing Then Assert.Contains("更新失败！" & vbCrLf, msgs)
+            Assert.DoesNotContain("更新完成...", msgs)
+            Assert.False(GetField(form, "flag"))
+            If logged IsNot Nothing Then
                 Dim logFile As String = Path.Combine(bin, "Log", "updateLog_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
-                Assert.Contains("(404)", File.ReadAllText(logFile, Encoding.GetEncoding("gb2312")))
-            Finally
-                Environment.SetEnvironmentVariable("PATH", searchPath)
-            End Try
+                Assert.Contains(logged, File.ReadAllText(logFile, Encoding.GetEncoding("gb2312")))
+            End If
+            Dim started As String = Path.Combine(bin, "started.txt")    ' written by the stand-in 我帮开票.exe
+            For i As Integer = 1 To 100
+                If File.Exists(started) Then Exit For
+                Threading.Thread.Sleep(50)
+            Next
+            Assert.True(File.Exists(started))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FileThatCannotBePutInPlace_SaysTheUpdateFailed()
+        Served("/update/Log") = "新版本 Log"
+        WriteHandOff(BaseUrl & "/update/Log")
+        Directory.CreateDirectory(Path.Combine(bin, "Log"))          ' a folder of that name stands there
+        Using form As New Global.Update.Update()
+            Dim boxes As List(Of String) = Run(form)
+            Dim msgs As List(Of String) = GetField(form, "msgList")
+
+            Assert.Equal({"更新失败，请手动启动主程序！"}, boxes)
+            Assert.Equal("更新失败！" & vbCrLf, msgs.Last())
+            Assert.False(GetField(form, "flag"))
         End Using
     End Sub
 
