@@ -55,7 +55,7 @@ Public Class UpdateTests
     ''' <summary>No hand-off file, or a download that fails: each says so and starts the old program.</summary>
     <Theory>
     <InlineData(Nothing, "无可更新文件！", Nothing)>
-    <InlineData("missing.txt", "missing.txt下载失败！", "(404)")>
+    <InlineData("missing.txt", "文件{0}下载失败！", "(404)")>
     Public Sub FailedUpdateSaysSoAndStartsTheOldProgram(listed As String, said As String, logged As String)
         If listed IsNot Nothing Then WriteHandOff(BaseUrl & "/update/" & listed)
         Directory.CreateDirectory(Path.Combine(bin, "Log"))
@@ -64,7 +64,7 @@ Public Class UpdateTests
             Dim msgs As List(Of String) = GetField(form, "msgList")
 
             Assert.Equal({"更新失败，即将启动主程序。"}, boxes)
-            Assert.Contains(msgs, Function(m) m.EndsWith(said & vbCrLf))
+            Assert.Contains(String.Format(said, BaseUrl & "/update/" & listed) & vbCrLf, msgs)
             If listed IsNot Nothing Then Assert.Contains("更新失败！" & vbCrLf, msgs)
             Assert.DoesNotContain("更新完成...", msgs)
             Assert.False(GetField(form, "flag"))
