@@ -1,5 +1,5 @@
 // Stand-in for the program's hidden string table (Resources2.LocalStrings). It holds no text and
-// decodes nothing: every id stands as the token ".//s<id>", the same from both names.
+// decodes nothing: every id stands as the token ".//s<id>".
 namespace Resources2
 {
     public static class LocalStrings
@@ -7,11 +7,6 @@ namespace Resources2
         public static string GetString(int id)
         {
             return ".//s" + id;
-        }
-
-        public static string XkM0CWgrCT(int id)
-        {
-            return GetString(id);
         }
     }
 }

@@ -70,9 +70,9 @@ namespace zhfwpt {
             // 
             this.richTextBox1.BackColor = SystemColors.Control;
             this.richTextBox1.BorderStyle = BorderStyle.None;
-            this.richTextBox1.Font = new Font(Resources2.LocalStrings.XkM0CWgrCT(1308), 10f);
+            this.richTextBox1.Font = new Font(Resources2.LocalStrings.GetString(1308), 10f);
             this.richTextBox1.Location = new Point(3, 19);
-            this.richTextBox1.Name = Resources2.LocalStrings.XkM0CWgrCT(3134);
+            this.richTextBox1.Name = Resources2.LocalStrings.GetString(3134);
             this.richTextBox1.ReadOnly = true;
             this.richTextBox1.Size = new Size(278, 159);
             this.richTextBox1.TabIndex = 2;
@@ -86,11 +86,11 @@ namespace zhfwpt {
             this.ClientSize = new Size(284, 183);
             this.Controls.Add(this.richTextBox1);
             this.FormBorderStyle = FormBorderStyle.FixedDialog;
-            this.Icon = (Icon)resources.GetObject(Resources2.LocalStrings.XkM0CWgrCT(1784));
+            this.Icon = (Icon)resources.GetObject(Resources2.LocalStrings.GetString(1784));
             this.MaximizeBox = false;
             this.MinimizeBox = false;
-            this.Name = Resources2.LocalStrings.XkM0CWgrCT(3162);
-            this.Text = Resources2.LocalStrings.XkM0CWgrCT(3180);
+            this.Name = Resources2.LocalStrings.GetString(3162);
+            this.Text = Resources2.LocalStrings.GetString(3180);
             this.TopMost = true;
             this.Load += new EventHandler(this.FrmNews_Load);
             this.ResumeLayout(false);

@@ -83,10 +83,10 @@ namespace zhfwpt {
             // 
             // txtKey
             // 
-            this.txtKey.Font = new Font(Resources2.LocalStrings.XkM0CWgrCT(1968), 9f);
+            this.txtKey.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
             this.txtKey.Location = new Point(75, 22);
             this.txtKey.Margin = new Padding(3, 4, 3, 4);
-            this.txtKey.Name = Resources2.LocalStrings.XkM0CWgrCT(3214);
+            this.txtKey.Name = Resources2.LocalStrings.GetString(3214);
             this.txtKey.Size = new Size(223, 21);
             this.txtKey.TabIndex = 1;
             this.txtKey.KeyDown += new KeyEventHandler(this.txtKey_KeyDown);
@@ -94,36 +94,36 @@ namespace zhfwpt {
             // label1
             // 
             this.label1.AutoSize = true;
-            this.label1.Font = new Font(Resources2.LocalStrings.XkM0CWgrCT(1968), 9f);
+            this.label1.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
             this.label1.Location = new Point(3, 26);
-            this.label1.Name = Resources2.LocalStrings.XkM0CWgrCT(1992);
+            this.label1.Name = Resources2.LocalStrings.GetString(1992);
             this.label1.Size = new Size(77, 12);
             this.label1.TabIndex = 22;
-            this.label1.Text = Resources2.LocalStrings.XkM0CWgrCT(3232);
+            this.label1.Text = Resources2.LocalStrings.GetString(3232);
             // 
             // btnQc
             // 
-            this.btnQc.Font = new Font(Resources2.LocalStrings.XkM0CWgrCT(1968), 9f);
+            this.btnQc.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
             this.btnQc.ImageAlign = ContentAlignment.MiddleLeft;
             this.btnQc.Location = new Point(178, 57);
             this.btnQc.Margin = new Padding(3, 4, 3, 4);
-            this.btnQc.Name = Resources2.LocalStrings.XkM0CWgrCT(1714);
+            this.btnQc.Name = Resources2.LocalStrings.GetString(1714);
             this.btnQc.Size = new Size(80, 33);
             this.btnQc.TabIndex = 3;
-            this.btnQc.Text = Resources2.LocalStrings.XkM0CWgrCT(1734);
+            this.btnQc.Text = Resources2.LocalStrings.GetString(1734);
             this.btnQc.UseVisualStyleBackColor = true;
             this.btnQc.Click += new EventHandler(this.btnQc_Click);
             // 
             // btnOk
             // 
-            this.btnOk.Font = new Font(Resources2.LocalStrings.XkM0CWgrCT(1968), 9f);
+            this.btnOk.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
             this.btnOk.ImageAlign = ContentAlignment.MiddleLeft;
             this.btnOk.Location = new Point(45, 58);
             this.btnOk.Margin = new Padding(3, 4, 3, 4);
-            this.btnOk.Name = Resources2.LocalStrings.XkM0CWgrCT(2020);
+            this.btnOk.Name = Resources2.LocalStrings.GetString(2020);
             this.btnOk.Size = new Size(80, 33);
             this.btnOk.TabIndex = 2;
-            this.btnOk.Text = Resources2.LocalStrings.XkM0CWgrCT(2038);
+            this.btnOk.Text = Resources2.LocalStrings.GetString(2038);
             this.btnOk.UseVisualStyleBackColor = true;
             this.btnOk.Click += new EventHandler(this.btnOk_Click);
             // 
@@ -137,12 +137,12 @@ namespace zhfwpt {
             this.Controls.Add(this.btnQc);
             this.Controls.Add(this.btnOk);
             this.FormBorderStyle = FormBorderStyle.FixedSingle;
-            this.Icon = (Icon)resources.GetObject(Resources2.LocalStrings.XkM0CWgrCT(1784));
+            this.Icon = (Icon)resources.GetObject(Resources2.LocalStrings.GetString(1784));
             this.MaximizeBox = false;
             this.MinimizeBox = false;
-            this.Name = Resources2.LocalStrings.XkM0CWgrCT(3248);
+            this.Name = Resources2.LocalStrings.GetString(3248);
             this.StartPosition = FormStartPosition.CenterParent;
-            this.Text = Resources2.LocalStrings.XkM0CWgrCT(3270);
+            this.Text = Resources2.LocalStrings.GetString(3270);
             this.Load += new EventHandler(this.FrmSearch_Load);
             this.ResumeLayout(false);
             this.PerformLayout();

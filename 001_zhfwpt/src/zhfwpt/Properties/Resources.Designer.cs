@@ -49,55 +49,55 @@ namespace zhfwpt.Properties
 
 		internal static System.Drawing.Bitmap LoadBitmap1()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7304), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7304), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap2()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7314), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7314), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap3()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7328), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7328), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap4()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7342), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7342), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap5()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7356), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7356), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadCodeBitmap()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7370), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7370), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap7()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7384), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7384), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap8()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7398), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7398), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap9()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.XkM0CWgrCT(7412), resourceCulture);
+			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7412), resourceCulture);
 			return (System.Drawing.Bitmap)@object;
 		}
 	}
