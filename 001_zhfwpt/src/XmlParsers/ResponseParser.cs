@@ -1,5 +1,6 @@
 using System;
 using System.Xml;
+using AppConfig;
 
 namespace XmlParsers
 {
@@ -30,7 +31,7 @@ namespace XmlParsers
                 response.SetReturnMessage(doc.SelectSingleNode(Resources2.LocalStrings.GetString(50)).InnerText.Trim());
                 // Equals is ordinal and exact, so the code must match after Trim, with no case
                 // folding.
-                if(response.GetReturnCode().Equals(Resources2.LocalStrings.GetString(98)))
+                if(response.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     response.SetField1(doc.SelectSingleNode(Resources2.LocalStrings.GetString(104)).InnerText.Trim());
                     response.SetField2(doc.SelectSingleNode(Resources2.LocalStrings.GetString(148)).InnerText.Trim());
@@ -61,7 +62,7 @@ namespace XmlParsers
                 doc.LoadXml(xml);
                 response.SetReturnCode(doc.SelectSingleNode(Resources2.LocalStrings.GetString(0)).InnerText.Trim());
                 response.SetReturnMessage(doc.SelectSingleNode(Resources2.LocalStrings.GetString(50)).InnerText.Trim());
-                if(response.GetReturnCode().Equals(Resources2.LocalStrings.GetString(98)))
+                if(response.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     response.SetField1(doc.SelectSingleNode(Resources2.LocalStrings.GetString(296)).InnerText.Trim());
                     response.SetField2(doc.SelectSingleNode(Resources2.LocalStrings.GetString(340)).InnerText.Trim());
@@ -93,7 +94,7 @@ namespace XmlParsers
                 doc.LoadXml(xml);
                 response.SetReturnCode(doc.SelectSingleNode(Resources2.LocalStrings.GetString(0)).InnerText.Trim());
                 response.SetReturnMessage(doc.SelectSingleNode(Resources2.LocalStrings.GetString(50)).InnerText.Trim());
-                if(response.GetReturnCode().Equals(Resources2.LocalStrings.GetString(98)))
+                if(response.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     response.SetField1(doc.SelectSingleNode(Resources2.LocalStrings.GetString(624)).InnerText.Trim());
                     response.SetField2(doc.SelectSingleNode(Resources2.LocalStrings.GetString(660)).InnerText.Trim());
@@ -126,7 +127,7 @@ namespace XmlParsers
                 doc.LoadXml(xml);
                 response.SetReturnCode(doc.SelectSingleNode(Resources2.LocalStrings.GetString(0)).InnerText.Trim());
                 response.SetReturnMessage(doc.SelectSingleNode(Resources2.LocalStrings.GetString(50)).InnerText.Trim());
-                if(response.GetReturnCode().Equals(Resources2.LocalStrings.GetString(98)))
+                if(response.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     // If the list node is absent, list is null and the loop throws into the catch.
                     XmlNode list = doc.SelectSingleNode(Resources2.LocalStrings.GetString(966));
