@@ -27,7 +27,7 @@ namespace zhfwpt.Tests
         {
             FileListResponse r = ResponseParser.ParseItemListResponse("<r><s0>.//s98</s0><s50/><s966>"
                 + "<i><s998>http://h/a.dll</s998><s1006>2</s1006><s1020/><s1036/><s1044/></i><i><s998>http://h/b.dll</s998></i></s966></r>");
-            Assert.Equal(".//s98", r.GetMsgCode());
+            Assert.Equal(".//s98", r.GetReturnCode());
             Assert.Equal(new[] { "http://h/a.dll=2" }, r.GetItems().Select(i => i.GetName() + "=" + i.GetValue()));
             Assert.NotEqual("", r.GetMsg());
         }

@@ -19,8 +19,6 @@ namespace XmlParsers
 
         public string GetReturnCode() { return returnCode; }
 
-        public string GetMsgCode() { return GetReturnCode(); }
-
         public string GetMsg() { return returnMessage; }
 
         public void SetField1(string value) { field1 = value; }

@@ -275,7 +275,7 @@ namespace zhfwpt
                 // Automatic check flow: notice fails, stop quietly; version matches, stop; update
                 // flag set, stop unless checked by hand. Only then fetch the file list and start
                 // Update.exe.
-                if (!checkObj.GetMsgCode().Equals(Constant.CHECKSUCCESS))
+                if (!checkObj.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     if (IDCardState)//仅在手动检查时提示
                     {
@@ -302,7 +302,7 @@ namespace zhfwpt
                 result = yysvr1.getBbcb();
                 log.Info("从业务接口获取返回的结果CreatQr为：" + result);
                 FileListResponse checkObj1 = ResponseParser.ParseItemListResponse(result);
-                if (!checkObj1.GetMsgCode().Equals(Constant.CHECKSUCCESS))
+                if (!checkObj1.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     if (IDCardState)//仅在手动检查时提示
                     {
@@ -587,7 +587,7 @@ namespace zhfwpt
 
                 // Returns "" on any failure, so GetQrCode leaves the current QR code and page as
                 // they are.
-                if (!loginInfo.GetMsgCode().Equals(Constant.CHECKSUCCESS))
+                if (!loginInfo.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     System.Windows.Forms.MessageBox.Show(loginInfo.GetMsg(), "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     return "";
@@ -1571,7 +1571,7 @@ namespace zhfwpt
                 log.Info("调取login返回结果");
                 DetailedResponse loginInfo = ResponseParser.ParseDetailedResponse(outInfo);
 
-                if (!loginInfo.GetMsgCode().Equals(Constant.CHECKSUCCESS))
+                if (!loginInfo.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     System.Windows.Forms.MessageBox.Show(loginInfo.GetMsg(), "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     return;
