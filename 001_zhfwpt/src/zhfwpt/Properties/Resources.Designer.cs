@@ -23,14 +23,11 @@ namespace zhfwpt.Properties
 		{
 			get
 			{
-				ResourceManager val = resourceMan;
-				if (object.ReferenceEquals(val, null))
+				if (object.ReferenceEquals(resourceMan, null))
 				{
-					ResourceManager val2 = new ResourceManager("zhfwpt.Properties.Resources", typeof(Resources).Assembly);
-					resourceMan = val2;
-					val = val2;
+					resourceMan = new ResourceManager("zhfwpt.Properties.Resources", typeof(Resources).Assembly);
 				}
-				return val;
+				return resourceMan;
 			}
 		}
 
@@ -49,56 +46,47 @@ namespace zhfwpt.Properties
 
 		internal static System.Drawing.Bitmap LoadBitmap1()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7304), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7304), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap2()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7314), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7314), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap3()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7328), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7328), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap4()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7342), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7342), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap5()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7356), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7356), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadCodeBitmap()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7370), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7370), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap7()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7384), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7384), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap8()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7398), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7398), resourceCulture);
 		}
 
 		internal static System.Drawing.Bitmap LoadBitmap9()
 		{
-			object @object = Manager.GetObject(Resources2.LocalStrings.GetString(7412), resourceCulture);
-			return (System.Drawing.Bitmap)@object;
+			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7412), resourceCulture);
 		}
 	}
 }
