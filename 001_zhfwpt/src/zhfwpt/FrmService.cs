@@ -1252,7 +1252,7 @@ namespace zhfwpt
         {
             try
             {
-                pictureBoxStand.Image = Properties.Resources.LoadBitmap3();
+                pictureBoxStand.Image = Properties.Resources.LoadStandHoverBitmap();
             }
             catch (Exception)
             {
@@ -1265,7 +1265,7 @@ namespace zhfwpt
             try
             {
 
-                pictureBoxStand.Image = Properties.Resources.LoadBitmap2();
+                pictureBoxStand.Image = Properties.Resources.LoadStandBitmap();
 
             }
             catch (Exception)
@@ -1291,7 +1291,7 @@ namespace zhfwpt
             try
             {
 
-                pictureBoxCode.Image = Properties.Resources.LoadBitmap7();
+                pictureBoxCode.Image = Properties.Resources.LoadCodeHoverBitmap();
 
             }
             catch (Exception)
@@ -1304,7 +1304,7 @@ namespace zhfwpt
             try
             {
                 this.WindowState = FormWindowState.Minimized;
-                pictureBoxStand.Image = Properties.Resources.LoadBitmap2();
+                pictureBoxStand.Image = Properties.Resources.LoadStandBitmap();
 
             }
             catch (Exception)
@@ -1348,7 +1348,7 @@ namespace zhfwpt
             try
             {
 
-                pictureBoxSearch.Image = Properties.Resources.LoadBitmap9();
+                pictureBoxSearch.Image = Properties.Resources.LoadSearchHoverBitmap();
 
             }
             catch (Exception)
@@ -1361,7 +1361,7 @@ namespace zhfwpt
             try
             {
 
-                pictureBoxSearch.Image = Properties.Resources.LoadBitmap8();
+                pictureBoxSearch.Image = Properties.Resources.LoadSearchBitmap();
 
             }
             catch (Exception)
@@ -1412,7 +1412,7 @@ namespace zhfwpt
             try
             {
 
-                pictureBoxSearch.Image = Properties.Resources.LoadBitmap8();
+                pictureBoxSearch.Image = Properties.Resources.LoadSearchBitmap();
 
                 if (dataGridView1.RowCount == 0)
                 {
@@ -2167,7 +2167,7 @@ namespace zhfwpt
             // 
             this.pictureBoxStand.BackColor = System.Drawing.Color.Transparent;
             this.pictureBoxStand.Cursor = System.Windows.Forms.Cursors.Hand;
-            this.pictureBoxStand.Image = Properties.Resources.LoadBitmap2();
+            this.pictureBoxStand.Image = Properties.Resources.LoadStandBitmap();
             this.pictureBoxStand.Location = new System.Drawing.Point(311, 5);
             this.pictureBoxStand.Name = "pictureBoxStand";
             this.pictureBoxStand.Size = new System.Drawing.Size(18, 18);

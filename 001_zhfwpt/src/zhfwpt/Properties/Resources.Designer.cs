@@ -49,12 +49,12 @@ namespace zhfwpt.Properties
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7304), resourceCulture);
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap2()
+		internal static System.Drawing.Bitmap LoadStandBitmap()
 		{
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7314), resourceCulture);
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap3()
+		internal static System.Drawing.Bitmap LoadStandHoverBitmap()
 		{
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7328), resourceCulture);
 		}
@@ -74,17 +74,17 @@ namespace zhfwpt.Properties
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7370), resourceCulture);
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap7()
+		internal static System.Drawing.Bitmap LoadCodeHoverBitmap()
 		{
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7384), resourceCulture);
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap8()
+		internal static System.Drawing.Bitmap LoadSearchBitmap()
 		{
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7398), resourceCulture);
 		}
 
-		internal static System.Drawing.Bitmap LoadBitmap9()
+		internal static System.Drawing.Bitmap LoadSearchHoverBitmap()
 		{
 			return (System.Drawing.Bitmap)Manager.GetObject(Resources2.LocalStrings.GetString(7412), resourceCulture);
 		}
