@@ -150,7 +150,7 @@ namespace HardwareInfo
 		/// Returns the first baseboard serial only, or null when no instance exists; a null
 		/// SerialNumber throws and yields an empty string.
 		/// </summary>
-		public string GetFirstWmiValue()
+		public string GetBaseBoardSerialNumber()
 		{
 			try
 			{

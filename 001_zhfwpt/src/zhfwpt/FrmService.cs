@@ -571,7 +571,7 @@ namespace zhfwpt
                 {
                     // 获取机器码
                     HardwareInfoReader reader = new HardwareInfoReader();
-                    buf = reader.GetFirstWmiValue();
+                    buf = reader.GetBaseBoardSerialNumber();
                     buf = buf + "@@" + reader.GetBiosSerialNumber();
                     buf = buf + "@@" + reader.GetDiskSerialNumber();
                     buf = buf + "@@" + reader.GetEnabledMacAddress();
@@ -1560,7 +1560,7 @@ namespace zhfwpt
             {
                 // 获取机器码
                 HardwareInfoReader reader = new HardwareInfoReader();
-                buf = reader.GetFirstWmiValue();
+                buf = reader.GetBaseBoardSerialNumber();
                 buf = buf + "@@" + reader.GetBiosSerialNumber();
                 buf = buf + "@@" + reader.GetDiskSerialNumber();
                 buf = buf + "@@" + reader.GetEnabledMacAddress();
