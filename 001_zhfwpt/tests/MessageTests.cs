@@ -34,7 +34,7 @@ namespace zhfwpt.Tests
             AppSettings.ClientId = "T" + Guid.NewGuid().ToString("N");
             Queue<string> queue = new Queue<string>();
             QueueListener listener = new QueueListener(queue);
-            listener.Start2();
+            listener.Start();
             try
             {
                 SendToBroker(AppSettings.ClientId, "张三|110101199001011234|2026-12-15 10:00|发票代开");
@@ -43,7 +43,7 @@ namespace zhfwpt.Tests
             }
             finally
             {
-                listener.Stop2();
+                listener.Stop();
             }
         }
 

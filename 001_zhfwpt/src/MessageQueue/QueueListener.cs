@@ -49,7 +49,7 @@ namespace MessageQueue
         }
 
         //开始监听
-        public void Start2() {            
+        public void Start() {            
             try
             {
                 // ClientId must be set before Start, because the broker fixes it once the
@@ -73,7 +73,7 @@ namespace MessageQueue
 
         
         //停止监听
-        public void Stop2() {
+        public void Stop() {
             try
             {
                 //关闭服务

@@ -1654,7 +1654,7 @@ namespace zhfwpt
                 // tick.
                 mAMQ = new QueueListener(queue);
 
-                mAMQ.Start2();
+                mAMQ.Start();
             }
             catch (Exception ex)
             {
