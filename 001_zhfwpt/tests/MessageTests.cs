@@ -75,7 +75,7 @@ namespace zhfwpt.Tests
             {
                 Receive(form, "更新开始");
                 Assert.Equal("T0001", AppSettings.ClientId);
-                Assert.Equal("http://127.0.0.1:8095/files/qr-new", AppSettings.LogDirectory);
+                Assert.Equal("http://127.0.0.1:8095/files/qr-new", AppSettings.QrCodeUrl);
                 Assert.Equal("http://127.0.0.1:8095/files/qr-new", ServiceTests.Decode(Get<PictureBox>(form, "pictureBoxQrCode").Image));
             }
         }

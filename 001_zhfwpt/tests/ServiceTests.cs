@@ -100,19 +100,19 @@ namespace zhfwpt.Tests
         public void QrTab_CodeButtonAndPrintPage_ShowTheLoginsQrContent()
         {
             ResetSettings();
-            AppSettings.LogDirectory = "http://127.0.0.1:8095/files/qr.html?queue=T0001";
+            AppSettings.QrCodeUrl = "http://127.0.0.1:8095/files/qr.html?queue=T0001";
             using (FrmService form = new FrmService())
             {
                 QrTab(form);
                 Image code = Get<PictureBox>(form, "pictureBoxQrCode").Image;
-                Assert.Equal(AppSettings.LogDirectory, Decode(code));
+                Assert.Equal(AppSettings.QrCodeUrl, Decode(code));
 
                 using (Bitmap page = new Bitmap(300, 300))
                 using (Graphics g = Graphics.FromImage(page))
                 {
                     g.Clear(Color.White);
                     Call(form, "printDocument_PrintPage", null, new PrintPageEventArgs(g, Rectangle.Empty, Rectangle.Empty, new PageSettings()));
-                    Assert.Equal(AppSettings.LogDirectory, Decode(page));
+                    Assert.Equal(AppSettings.QrCodeUrl, Decode(page));
                 }
 
                 string shown = null;
@@ -121,7 +121,7 @@ namespace zhfwpt.Tests
                     shown = Decode(Get<PictureBox>(f, "pictureBoxQrCode").Image);
                     return DialogResult.Cancel;
                 });
-                Assert.Equal(AppSettings.LogDirectory, shown);
+                Assert.Equal(AppSettings.QrCodeUrl, shown);
             }
         }
 
@@ -133,7 +133,7 @@ namespace zhfwpt.Tests
             {
                 // No log-in is running or gave QR content: the tab returns with no code. (Were it
                 // to wait, the content set 2 s later would end the wait and fail the test.)
-                using (new System.Threading.Timer(delegate { AppSettings.LogDirectory = "late"; }, null, 2000, -1))
+                using (new System.Threading.Timer(delegate { AppSettings.QrCodeUrl = "late"; }, null, 2000, -1))
                     QrTab(form);
                 Assert.Null(Get<PictureBox>(form, "pictureBoxQrCode").Image);
                 Assert.Equal(new[] { "二维码未生成", "二维码未生成" }, Answering(() =>
@@ -149,13 +149,13 @@ namespace zhfwpt.Tests
         {
             ResetSettings();
             AppSettings.ServerHost = "http://127.0.0.1:8095/files/d.html";
-            AppSettings.LogDirectory = "http://127.0.0.1:8095/files/qr.html";
+            AppSettings.QrCodeUrl = "http://127.0.0.1:8095/files/qr.html";
             using (FrmService form = new FrmService())
             {
                 Call(form, "tsmJump_Click", null, null);
                 Call(form, "tsmWebLink_Click", null, null);
                 FrmWeb[] webs = Application.OpenForms.OfType<FrmWeb>().ToArray();
-                Assert.Equal(new[] { "640x540 开票平台 " + AppSettings.ServerHost, "1024x768 服务台 " + AppSettings.LogDirectory },
+                Assert.Equal(new[] { "640x540 开票平台 " + AppSettings.ServerHost, "1024x768 服务台 " + AppSettings.QrCodeUrl },
                     webs.Select(w => w.Width + "x" + w.Height + " " + w.Text + " " + Get<string>(w, "url")));
                 foreach (FrmWeb w in webs)
                     w.Close();

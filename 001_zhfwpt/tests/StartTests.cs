@@ -20,9 +20,9 @@ namespace zhfwpt.Tests
                 Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive));
                 Assert.NotNull(Get<object>(form, "mAMQ"));
                 Assert.Equal("T0001", AppSettings.ClientId);
-                Assert.Equal("http://127.0.0.1:8095/files/qr.html?queue=T0001", AppSettings.LogDirectory);
+                Assert.Equal("http://127.0.0.1:8095/files/qr.html?queue=T0001", AppSettings.QrCodeUrl);
                 Assert.Equal("http://127.0.0.1:8095/files/d.html", AppSettings.ServerHost);
-                Assert.Equal("http://127.0.0.1:8095/files/m.html", AppSettings.Password);
+                Assert.Equal("http://127.0.0.1:8095/files/m.html", AppSettings.MessageServer);
                 Assert.Equal(318, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.True(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
                 Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadSecond").IsAlive));

@@ -46,10 +46,10 @@ namespace zhfwpt.Tests
         public static void ResetSettings()
         {
             AppSettings.ClientId = "";
-            AppSettings.LogDirectory = "";
+            AppSettings.QrCodeUrl = "";
             AppSettings.ServerHost = "";
-            AppSettings.Password = "";
-            AppSettings.ConfigFilePath = "";
+            AppSettings.MessageServer = "";
+            AppSettings.SearchKey = "";
         }
 
         public static T Get<T>(object o, string field)

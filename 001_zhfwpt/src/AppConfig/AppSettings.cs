@@ -10,14 +10,14 @@ namespace AppConfig
     {
         public static String BrokerUri = "";
         public static String UserName = "";
-        public static String Password = "";
+        public static String MessageServer = "";
         public static String ServerHost = "";
 
         public static String ClientId = "";
-        public static String LogDirectory = "";
+        public static String QrCodeUrl = "";
         public static String ChannelId = "gwdc";
         public static String ProductName = "";
-        public static String ConfigFilePath = "";
+        public static String SearchKey = "";
         public static String AppVersion = "1.0.2.0";
     }
 }

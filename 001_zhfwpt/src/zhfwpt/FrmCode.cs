@@ -6,7 +6,7 @@ namespace zhfwpt {
     using ThoughtWorks.QRCode.Codec;
 
     /// <summary>
-    /// 二维码窗口: shows the QR code of the log-in's QR content (AppSettings.LogDirectory), encoded
+    /// 二维码窗口: shows the QR code of the log-in's QR content (AppSettings.QrCodeUrl), encoded
     /// as the QR tab does. Before log-in has supplied it the window stays blank.
     /// </summary>
     public class FrmCode : Form {
@@ -18,10 +18,10 @@ namespace zhfwpt {
 
         private void FrmCode_Load(object sender, EventArgs e) {
             try {
-                if (AppSettings.LogDirectory.Trim().Length != 0) {
+                if (AppSettings.QrCodeUrl.Trim().Length != 0) {
                     QRCodeEncoder qrCodeEncoder = new QRCodeEncoder();
                     qrCodeEncoder.QRCodeVersion = 0;
-                    this.pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.LogDirectory, System.Text.Encoding.UTF8);
+                    this.pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.QrCodeUrl, System.Text.Encoding.UTF8);
                 }
             } catch (Exception) {
             }

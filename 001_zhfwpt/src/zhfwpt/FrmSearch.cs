@@ -18,7 +18,7 @@ namespace zhfwpt {
             InitializeComponent();
             // Cleared on open so a stale value from an earlier search is not mistaken for a new
             // one.
-            AppConfig.AppSettings.ConfigFilePath = "";
+            AppConfig.AppSettings.SearchKey = "";
         }
 
         private void btnQc_Click(object sender, EventArgs e) {
@@ -47,9 +47,9 @@ namespace zhfwpt {
                 if (this.txtKey.Text.Trim().Length == 0) {
                     MessageBox.Show("纳税人的名称或缩写不能为空！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 } else {
-                    // The trimmed term is handed to the caller through the shared ConfigFilePath
+                    // The trimmed term is handed to the caller through the shared SearchKey
                     // setting, which the caller reads after the dialog closes.
-                    AppConfig.AppSettings.ConfigFilePath = this.txtKey.Text.Trim();
+                    AppConfig.AppSettings.SearchKey = this.txtKey.Text.Trim();
                     this.Close();
                     base.Dispose();
                 }

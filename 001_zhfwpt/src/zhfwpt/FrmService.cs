@@ -603,9 +603,7 @@ namespace zhfwpt
                 //更新消息服务器地址
                 if (loginInfo.GetMessageServer().Trim().Length != 0)
                 {
-                    // AppSettings.Password holds the message-server address. It is also the page
-                    // ieBrowser shows.
-                    AppSettings.Password = loginInfo.GetMessageServer();
+                    AppSettings.MessageServer = loginInfo.GetMessageServer();
                     dataGridView1.Height = 318;
                 }
                 //更新二维码服务端接口地址
@@ -622,8 +620,7 @@ namespace zhfwpt
                 //更新二维码内容
                 if (loginInfo.GetQrCodeContent().Trim().Length != 0)
                 {
-                    // AppSettings.LogDirectory holds the text encoded into the QR code.
-                    AppSettings.LogDirectory = loginInfo.GetQrCodeContent();
+                    AppSettings.QrCodeUrl = loginInfo.GetQrCodeContent();
                 }
                 return outInfo;
             }
@@ -651,19 +648,19 @@ namespace zhfwpt
                 // handler then encodes the code itself.
                 QrCodeState = false;
                 //判断生成二维码
-                if (AppSettings.LogDirectory.Trim().Length != 0)
+                if (AppSettings.QrCodeUrl.Trim().Length != 0)
                 {
                     ThoughtWorks.QRCode.Codec.QRCodeEncoder qrCodeEncoder = new ThoughtWorks.QRCode.Codec.QRCodeEncoder();
                     // Version 0 lets the encoder pick the smallest QR version that fits the
                     // content.
                     qrCodeEncoder.QRCodeVersion = 0;
-                    pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.LogDirectory, System.Text.Encoding.UTF8);
+                    pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.QrCodeUrl, System.Text.Encoding.UTF8);
                     pictureBoxQrCode.Refresh();
                     QrCodeState = true; //生成二维码状态
                     log.Info("二维码图片生成成功");
                 }
                 //设置网页
-                ieBrowser.Navigate(AppSettings.Password);
+                ieBrowser.Navigate(AppSettings.MessageServer);
 
 
             }
@@ -1063,7 +1060,7 @@ namespace zhfwpt
                     this.btnPrint.Focus();
                     // Pumps messages every 100 ms while the login at start runs. A login that ended
                     // without QR content leaves the tab without a code.
-                    while (AppSettings.LogDirectory.Trim().Length == 0)
+                    while (AppSettings.QrCodeUrl.Trim().Length == 0)
                     {
                         if (threadFirst == null || !threadFirst.IsAlive)
                         {
@@ -1080,7 +1077,7 @@ namespace zhfwpt
                     // 显示生成的二维码图片
                     QRCodeEncoder qrCodeEncoder = new ThoughtWorks.QRCode.Codec.QRCodeEncoder();
                     qrCodeEncoder.QRCodeVersion = 0;
-                    pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.LogDirectory, System.Text.Encoding.UTF8);
+                    pictureBoxQrCode.Image = qrCodeEncoder.Encode(AppSettings.QrCodeUrl, System.Text.Encoding.UTF8);
                     QrCodeState = true;
                     log.Info("切换界面生成二维码成功");
                 }
@@ -1134,7 +1131,7 @@ namespace zhfwpt
 
             try
             {
-                FrmWeb frmWeb = new FrmWeb("服务台", AppSettings.LogDirectory, 1024, 768);
+                FrmWeb frmWeb = new FrmWeb("服务台", AppSettings.QrCodeUrl, 1024, 768);
                 frmWeb.Show();
 
             }
@@ -1421,9 +1418,9 @@ namespace zhfwpt
                 }
                 FrmSearch frmSrh = new FrmSearch();
                 frmSrh.ShowDialog();
-                // FrmSearch leaves the search text in AppSettings.ConfigFilePath. Empty means
+                // FrmSearch leaves the search text in AppSettings.SearchKey. Empty means
                 // cancelled.
-                if ((AppSettings.ConfigFilePath).Length == 0)
+                if (AppSettings.SearchKey.Length == 0)
                 {
                     return;
                 }
@@ -1433,7 +1430,7 @@ namespace zhfwpt
 
                     bool b = false;
                     Int32 n = 0;
-                    string indexAll = AppSettings.ConfigFilePath;
+                    string indexAll = AppSettings.SearchKey;
                     for (n = 0; n < dataGridView1.RowCount; n++)
                     {
                         Application.DoEvents();
@@ -1584,7 +1581,7 @@ namespace zhfwpt
                 //更新消息服务器地址
                 if (loginInfo.GetMessageServer().Trim().Length != 0)
                 {
-                    AppSettings.Password = loginInfo.GetMessageServer();
+                    AppSettings.MessageServer = loginInfo.GetMessageServer();
                     uiContext.Send(delegate { dataGridView1.Height = 318; }, null);
                 }
                 //更新二维码服务端接口地址
@@ -1601,7 +1598,7 @@ namespace zhfwpt
                 //更新二维码内容
                 if (loginInfo.GetQrCodeContent().Trim().Length != 0)
                 {
-                    AppSettings.LogDirectory = loginInfo.GetQrCodeContent();
+                    AppSettings.QrCodeUrl = loginInfo.GetQrCodeContent();
                 }
 
                 // Only reached after every check above passed, so IfSuccess is true only here.
@@ -1638,7 +1635,7 @@ namespace zhfwpt
 
                     SetRegistry(ieBrowser);
 
-                    ieBrowser.Navigate(AppSettings.Password);
+                    ieBrowser.Navigate(AppSettings.MessageServer);
                 }, null);
 
             }
