@@ -52,7 +52,7 @@ namespace zhfwpt.Tests
         {
             using (FrmService form = WithRows())
             {
-                Assert.Equal(new[] { "业务记录为空" }, Answering(() => Call(form, "pictureBoxSearch_Click_1", null, null), DialogResult.OK));
+                Assert.Equal(new[] { "业务记录为空" }, Answering(() => Call(form, "pictureBoxSearch_Click", null, null), DialogResult.OK));
             }
         }
 
@@ -63,7 +63,7 @@ namespace zhfwpt.Tests
             {
                 int searches = 0;
                 bool waiting = false;
-                var boxes = Answering(() => Call(form, "pictureBoxSearch_Click_1", null, null), (f, text) =>
+                var boxes = Answering(() => Call(form, "pictureBoxSearch_Click", null, null), (f, text) =>
                 {
                     if (f is FrmSearch)
                     {
@@ -90,7 +90,7 @@ namespace zhfwpt.Tests
             {
                 string[] shown = null;
                 bool searched = false;
-                Answering(() => Call(form, "pictureBoxSearch_Click_1", null, null), (f, text) =>
+                Answering(() => Call(form, "pictureBoxSearch_Click", null, null), (f, text) =>
                 {
                     if (f is FrmSearch)
                     {
@@ -144,9 +144,9 @@ namespace zhfwpt.Tests
             using (FrmService form = WithRows("a|1|2|3", "b|1|2|3", "c|1|2|3"))
             {
                 Grid(form).CurrentCell = Grid(form).Rows[1].Cells["Col_Time"];
-                Answering(() => Call(form, "btnDelete_Click", null, null), DialogResult.No);
+                Answering(() => Call(form, "tsmDeleteRow_Click", null, null), DialogResult.No);
                 Assert.Equal(3, Grid(form).RowCount);
-                Answering(() => Call(form, "btnDelete_Click", null, null), DialogResult.Yes);
+                Answering(() => Call(form, "tsmDeleteRow_Click", null, null), DialogResult.Yes);
                 Assert.Equal(new object[] { "c", "a" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_ywsLsh"].Value));
             }
         }

@@ -101,9 +101,9 @@ namespace zhfwpt.Tests
             using (FrmService form = new FrmService())
             {
                 form.Show();
-                PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive);
+                PumpUntil(() => !Get<System.Threading.Thread>(form, "threadLogin").IsAlive);
                 Get<Timer>(form, "timerMessage").Stop();
-                Set(form, "rfshFlag_num", 0);
+                Set(form, "refreshTicks", 0);
                 TextBox checkIn = Get<TextBox>(form, "tbIDCard");
                 Label notice = Get<Label>(form, "lbNotice");
                 int left = notice.Left;
@@ -115,7 +115,7 @@ namespace zhfwpt.Tests
                 Assert.False(checkIn.Focused);
                 Call(form, "getMessageFromQueue", null, null);
                 Assert.True(PumpUntil(() => checkIn.Focused));
-                Assert.Equal(0, Get<int>(form, "rfshFlag_num"));
+                Assert.Equal(0, Get<int>(form, "refreshTicks"));
                 Assert.Equal(left - 6 * 5, notice.Left);
             }
         }

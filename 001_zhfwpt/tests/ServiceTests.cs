@@ -34,7 +34,7 @@ namespace zhfwpt.Tests
 
         static List<string> SelfCheck(FrmService form)
         {
-            return Answering(() => Call(form, "btnVersion_Click", null, null), DialogResult.OK);
+            return Answering(() => Call(form, "tsmVersion_Click", null, null), DialogResult.OK);
         }
 
         [Fact]
@@ -46,7 +46,7 @@ namespace zhfwpt.Tests
                 Assert.Equal(new[] { "业务系统没打开排队采集状态，请联系相关人员开通，重新打开本服务" }, SelfCheck(form));
                 WriteData();
                 Assert.Equal(new[] { "当前已是最新版本" }, SelfCheck(form));
-                Assert.Empty(Answering(() => Call(form, "CreatQr"), DialogResult.OK));
+                Assert.Empty(Answering(() => Call(form, "CheckUpdate"), DialogResult.OK));
             }
         }
 
@@ -62,7 +62,7 @@ namespace zhfwpt.Tests
             WriteData(version: "1.0.3.0", manualOnly: "1");
             using (FrmService form = new FrmService())
             {
-                Assert.Empty(Answering(() => Call(form, "CreatQr"), DialogResult.OK));
+                Assert.Empty(Answering(() => Call(form, "CheckUpdate"), DialogResult.OK));
                 Assert.False(File.Exists(HandOffFile()));
             }
             WriteData();
@@ -78,7 +78,7 @@ namespace zhfwpt.Tests
                 FileListResponse list = ResponseParser.ParseItemListResponse(new zhfwpt.cc.vicp.welreza.YYWebService().getBbcb());
                 Dictionary<string, string> files = list.GetItems().ToDictionary(i => i.GetName(), i => i.GetValue());
                 using (FrmService form = new FrmService())
-                    Assert.True((bool)Call(form, "sendBbxx", "1.0.3.0", files));
+                    Assert.True((bool)Call(form, "WriteUpdateFile", "1.0.3.0", files));
                 Assert.Equal("1.0.3.0@http://127.0.0.1:8095/update/说明.txt#1.0.3.0", File.ReadAllText(HandOffFile(), Encoding.GetEncoding("gb2312")));
             }
             finally
@@ -152,7 +152,7 @@ namespace zhfwpt.Tests
             AppSettings.QrCodeUrl = "http://127.0.0.1:8095/files/qr.html";
             using (FrmService form = new FrmService())
             {
-                Call(form, "tsmJump_Click", null, null);
+                Call(form, "pictureBoxJump_Click", null, null);
                 Call(form, "tsmWebLink_Click", null, null);
                 FrmWeb[] webs = Application.OpenForms.OfType<FrmWeb>().ToArray();
                 Assert.Equal(new[] { "640x540 开票平台 " + AppSettings.ServerHost, "1024x768 服务台 " + AppSettings.QrCodeUrl },

@@ -17,15 +17,15 @@ namespace zhfwpt.Tests
             using (FrmService form = new FrmService())
             {
                 form.Show();
-                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive));
-                Assert.NotNull(Get<object>(form, "mAMQ"));
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadLogin").IsAlive));
+                Assert.NotNull(Get<object>(form, "queueListener"));
                 Assert.Equal("T0001", AppSettings.ClientId);
                 Assert.Equal("http://127.0.0.1:8095/files/qr.html?queue=T0001", AppSettings.QrCodeUrl);
                 Assert.Equal("http://127.0.0.1:8095/files/d.html", AppSettings.ServerHost);
                 Assert.Equal("http://127.0.0.1:8095/files/m.html", AppSettings.MessageServer);
                 Assert.Equal(318, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.True(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
-                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadSecond").IsAlive));
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadUpdate").IsAlive));
 
                 // The 12-hour refresh logs in again on the form's thread, where it may change controls.
                 System.Timers.Timer refresh = Get<System.Timers.Timer>(form, "dataTimer");
@@ -50,11 +50,11 @@ namespace zhfwpt.Tests
                 List<string> boxes = Answering(() =>
                 {
                     form.Show();
-                    PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive);
+                    PumpUntil(() => !Get<System.Threading.Thread>(form, "threadLogin").IsAlive);
                 }, DialogResult.OK);
                 Assert.Single(boxes);
                 Assert.Contains(message, boxes[0]);
-                Assert.Null(Get<object>(form, "mAMQ"));
+                Assert.Null(Get<object>(form, "queueListener"));
                 Assert.Equal(401, Get<DataGridView>(form, "dataGridView1").Height);
                 Assert.False(Get<System.Timers.Timer>(form, "dataTimer").Enabled);
             }

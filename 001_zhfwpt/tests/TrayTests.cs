@@ -40,7 +40,7 @@ namespace zhfwpt.Tests
             using (FrmService form = new FrmService())
             {
                 form.Show();
-                PumpUntil(() => Get<object>(form, "mAMQ") != null);
+                PumpUntil(() => Get<object>(form, "queueListener") != null);
                 Call(form, "pictureBoxStand_Click", null, null);
                 Assert.True(PumpUntil(() => !form.Visible));
                 Assert.True(Get<NotifyIcon>(form, "notifyIcon").Visible);
@@ -49,7 +49,7 @@ namespace zhfwpt.Tests
                 Assert.Equal(FormWindowState.Normal, form.WindowState);
                 Assert.False(form.TopMost);
                 // Under Mono hiding and showing load the form anew, and each load logs in again.
-                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadFirst").IsAlive));
+                Assert.True(PumpUntil(() => !Get<System.Threading.Thread>(form, "threadLogin").IsAlive));
             }
         }
 

@@ -4,7 +4,7 @@ namespace zhfwpt {
     using System.Windows.Forms;
 
     /// <summary>
-    /// Called when FrmInfo's button is pressed; FrmService hands in UpdateIEState.
+    /// Called when FrmInfo's button is pressed; FrmService hands in UpdateRowState.
     /// </summary>
     public delegate void ButtonClickedDelegate();
 

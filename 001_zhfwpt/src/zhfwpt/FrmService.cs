@@ -34,8 +34,8 @@ namespace zhfwpt
         /// takes the lock only around Dequeue.
         /// </summary>
         private Queue<string> queue = new Queue<string>(); // 定义存放接收到的消息的队列
-        QueueListener mAMQ;
-        private string buf = "";  //本地计算机串号
+        QueueListener queueListener;
+        private string machineCode = "";  //本地计算机串号
 
 
         public const int WM_SYSCOMMAND = 0x0112;
@@ -50,25 +50,25 @@ namespace zhfwpt
         /// </summary>
         System.Timers.Timer dataTimer = new System.Timers.Timer(1000 * 60 * 60 * 12); // 12小时自动刷新一次数据
 
-        private System.Threading.Thread threadFirst;   // 启动程序的第一次启动的线程
-        private System.Threading.Thread threadSecond;  // 检查版本更新的线程
+        private System.Threading.Thread threadLogin;   // 启动程序的第一次启动的线程
+        private System.Threading.Thread threadUpdate;  // 检查版本更新的线程
         private System.Threading.SynchronizationContext uiContext;  // the form's thread: Firstprocess changes controls through it
 
         /// <summary>
-        /// Row picked by double-click or search. UpdateIEState later writes into this row, and null
+        /// Row picked by double-click or search. UpdateRowState later writes into this row, and null
         /// means none has been picked yet. The row itself is kept, so check-ins inserted above it
         /// while FrmInfo is open do not move the mark to another row.
         /// </summary>
-        private DataGridViewRow indexRow = null; // 当前数据行
+        private DataGridViewRow openedRow = null; // 当前数据行
         private bool QrCodeState = false; // 二维码创建完成状态
-        private bool rfshFlag = false; // 右键菜单打开状态
+        private bool menuOpen = false; // 右键菜单打开状态
         private int flashtimes = 0; // 网页提示信息滚动计数
-        private int rfshFlag_num = 0; // 释放内存计数
+        private int refreshTicks = 0; // 释放内存计数
         /// <summary>
-        /// True only while the menu-driven self-check runs. It decides whether CreatQr shows
+        /// True only while the menu-driven self-check runs. It decides whether CheckUpdate shows
         /// message boxes.
         /// </summary>
-        private bool IDCardState = false; // 手动检查更新状态
+        private bool manualCheck = false; // 手动检查更新状态
 
 
 
@@ -153,8 +153,8 @@ namespace zhfwpt
             #region 窗体移动到右下角
             try
             {
-                // Turns off cross-thread checks for all controls. Firstprocess and CreatQr run off
-                // the UI thread; what they do to controls is handed to the form's thread.
+                // Turns off cross-thread checks for all controls. Firstprocess and CheckUpdate run
+                // off the UI thread; what they do to controls is handed to the form's thread.
                 Control.CheckForIllegalCrossThreadCalls = false;  // 跨线程访问控件
                 // Places the form 5 px in from the bottom-right corner of the primary screen's
                 // working area. For example, a 1920×1040 working area and the 337×475 client gives
@@ -240,10 +240,10 @@ namespace zhfwpt
                 dataGridView1.RowTemplate.ReadOnly = true;
                 dataGridView1.DefaultCellStyle.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft;
                 log.Info("从业务接口获取WebService参数：" + AppSettings.AppVersion);
-                // Login and setup run on threadFirst so the web-service calls do not hold up Load.
+                // Login and setup run on threadLogin so the web-service calls do not hold up Load.
                 uiContext = SynchronizationContext.Current;
-                threadFirst = new Thread(Firstprocess);
-                threadFirst.Start();
+                threadLogin = new Thread(Firstprocess);
+                threadLogin.Start();
 
             }
             catch (Exception ex)
@@ -262,14 +262,14 @@ namespace zhfwpt
         /// <summary>
         /// 检查版本更新
         /// </summary>
-        private void CreatQr()
+        private void CheckUpdate()
         {
             try
             {
                 Application.DoEvents();
                 zhfwpt.cc.vicp.welreza.YYWebService yysvr = new YYWebService();
                 string result = yysvr.FetchNotice();
-                log.Info("从业务接口CreatQr获取返回的结果");
+                log.Info("从业务接口CheckUpdate获取返回的结果");
                 ExtendedResponse checkObj = ResponseParser.ParseExtendedResponse(result);
 
                 // Automatic check flow: notice fails, stop quietly; version matches, stop; update
@@ -277,7 +277,7 @@ namespace zhfwpt
                 // Update.exe.
                 if (!checkObj.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
-                    if (IDCardState)//仅在手动检查时提示
+                    if (manualCheck)//仅在手动检查时提示
                     {
                         System.Windows.Forms.MessageBox.Show("业务系统没打开排队采集状态，请联系相关人员开通，重新打开本服务", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     }
@@ -285,7 +285,7 @@ namespace zhfwpt
                 }
                 if (checkObj.GetVersion().Equals(AppSettings.AppVersion))
                 {
-                    if (IDCardState)
+                    if (manualCheck)
                     {
                         System.Windows.Forms.MessageBox.Show("当前已是最新版本", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
@@ -293,18 +293,18 @@ namespace zhfwpt
                 }
                 // A success update flag lets only a manual check go on to update. The automatic
                 // check at startup stops here.
-                if (checkObj.GetUpdateFlag().Equals(Constant.CHECKSUCCESS) && !IDCardState)
+                if (checkObj.GetUpdateFlag().Equals(Constant.CHECKSUCCESS) && !manualCheck)
                 {                    
                     return;
                 }
 
                 zhfwpt.cc.vicp.welreza.YYWebService yysvr1 = new YYWebService();
                 result = yysvr1.getBbcb();
-                log.Info("从业务接口获取返回的结果CreatQr为：" + result);
+                log.Info("从业务接口获取返回的结果CheckUpdate为：" + result);
                 FileListResponse checkObj1 = ResponseParser.ParseItemListResponse(result);
                 if (!checkObj1.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
-                    if (IDCardState)//仅在手动检查时提示
+                    if (manualCheck)//仅在手动检查时提示
                     {
                         System.Windows.Forms.MessageBox.Show("业务系统没打开排队采集状态，请联系相关人员开通，重新打开本服务", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     }
@@ -323,7 +323,7 @@ namespace zhfwpt
 
                 // The update starts only after the info file is written. A false return ends the
                 // check with no message.
-                bool outcome = sendBbxx(checkObj.GetVersion(), paramMap);
+                bool outcome = WriteUpdateFile(checkObj.GetVersion(), paramMap);
                 if (!outcome)
                 {
                     return;
@@ -339,7 +339,7 @@ namespace zhfwpt
             catch (Exception ex)
             {
                 log.Error("创建二维码异常：" + ex.ToString());
-                if (IDCardState)
+                if (manualCheck)
                 {
                     System.Windows.Forms.MessageBox.Show("检查更新异常", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 }
@@ -351,7 +351,7 @@ namespace zhfwpt
         /// Writes the update info file next to the exe. Returns true only when the file exists
         /// afterwards, and false on any exception.
         /// </summary>
-        private bool sendBbxx(String yywlx, Dictionary<string, string> list)
+        private bool WriteUpdateFile(String version, Dictionary<string, string> files)
         {
             System.IO.FileStream fs = null;
             System.IO.StreamWriter sw = null;
@@ -364,11 +364,11 @@ namespace zhfwpt
 
                 // Builds "version@name#value@…". The Substring then cuts the last separator. For
                 // example, version "2.1" and {a:1} give "2.1@a#1@", which is written as "2.1@a#1".
-                string txt = yywlx + "@";
-                foreach (string k in list.Keys)
+                string txt = version + "@";
+                foreach (string k in files.Keys)
                 {
                     Application.DoEvents();
-                    txt = txt + k + "#" + list[k] + "@";
+                    txt = txt + k + "#" + files[k] + "@";
                 }
                 txt = txt.Substring(0, txt.Length - 1);
                 fs = new System.IO.FileStream(fileName, System.IO.FileMode.Create);
@@ -427,24 +427,24 @@ namespace zhfwpt
                 Application.DoEvents();
                 // 获取预约消息
                 getReceiveMsgByMq();
-                // rfshFlag_num counts 0..5. Every sixth tick, about 6 s at the 1000 ms interval,
+                // refreshTicks counts 0..5. Every sixth tick, about 6 s at the 1000 ms interval,
                 // focus returns to tbIDCard and the working set is trimmed.
-                if (5 != rfshFlag_num)
+                if (5 != refreshTicks)
                 {
-                    rfshFlag_num++;
+                    refreshTicks++;
                 }
                 else
                 {
-                    // Focus is left alone while the tray menu is open. rfshFlag is set by that
+                    // Focus is left alone while the tray menu is open. menuOpen is set by that
                     // menu's Opening and Closing events.
-                    if (!rfshFlag) {
+                    if (!menuOpen) {
 
                         this.tbIDCard.Focus();
 
                     }
                     // 释放进程占用的工作集内存
                     SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1);
-                    rfshFlag_num = 0;
+                    refreshTicks = 0;
                 }
 
 
@@ -560,28 +560,28 @@ namespace zhfwpt
         /// 重新登录并更新服务参数
         /// </summary>
         /// <returns></returns>
-        private string getReceiveMsgNew()
+        private string LoginAgain()
         {
             try
             {
 
-                // The machine code is built only once. Later logins reuse buf, which Firstprocess
-                // fills at startup.
-                if (buf.Trim().Length == 0)
+                // The machine code is built only once. Later logins reuse machineCode, which
+                // Firstprocess fills at startup.
+                if (machineCode.Trim().Length == 0)
                 {
                     // 获取机器码
                     HardwareInfoReader reader = new HardwareInfoReader();
-                    buf = reader.GetBaseBoardSerialNumber();
-                    buf = buf + "@@" + reader.GetBiosSerialNumber();
-                    buf = buf + "@@" + reader.GetDiskSerialNumber();
-                    buf = buf + "@@" + reader.GetEnabledMacAddress();
+                    machineCode = reader.GetBaseBoardSerialNumber();
+                    machineCode = machineCode + "@@" + reader.GetBiosSerialNumber();
+                    machineCode = machineCode + "@@" + reader.GetDiskSerialNumber();
+                    machineCode = machineCode + "@@" + reader.GetEnabledMacAddress();
                     // All whitespace is removed so the same machine always sends the same string.
-                    buf = Regex.Replace(buf, "\\s", "");
+                    machineCode = Regex.Replace(machineCode, "\\s", "");
                 }
                 Application.DoEvents();
                 zhfwpt.cc.vicp.welreza.YYWebService ws = new YYWebService();
                 string outInfo = "";
-                outInfo = ws.login(buf);
+                outInfo = ws.login(machineCode);
                 log.Info("调取login返回结果");
                 DetailedResponse loginInfo = ResponseParser.ParseDetailedResponse(outInfo);
 
@@ -639,7 +639,7 @@ namespace zhfwpt
 
             try
             {
-                string result = getReceiveMsgNew();
+                string result = LoginAgain();
                 if (result.Trim().Length == 0)
                 {
                     return;
@@ -864,7 +864,7 @@ namespace zhfwpt
         }
 
 
-        void dataGridViewQueue_SortCompare(object sender, DataGridViewSortCompareEventArgs e)
+        void dataGridView1_SortCompare(object sender, DataGridViewSortCompareEventArgs e)
         {
             try
             {
@@ -891,8 +891,8 @@ namespace zhfwpt
                 string id = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_id"].Value;
 
                 // Saved so the callback given to FrmInfo can mark this row's status.
-                indexRow = dataGridView1.Rows[e.RowIndex];
-                ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateIEState);
+                openedRow = dataGridView1.Rows[e.RowIndex];
+                ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateRowState);
                 FrmInfo frm = new FrmInfo(ywsLsh,
                                          bizName,
                                          bizDate,
@@ -1062,7 +1062,7 @@ namespace zhfwpt
                     // without QR content leaves the tab without a code.
                     while (AppSettings.QrCodeUrl.Trim().Length == 0)
                     {
-                        if (threadFirst == null || !threadFirst.IsAlive)
+                        if (threadLogin == null || !threadLogin.IsAlive)
                         {
                             return;
                         }
@@ -1088,12 +1088,11 @@ namespace zhfwpt
             }
         }
 
-        private void notifyIcon_MouseDoubleClick(object sender, MouseEventArgs e)
+        private void notifyIcon_MouseDown(object sender, MouseEventArgs e)
         {
             try
             {
-                // Despite its name, this handler is wired to MouseDown. It restores the window
-                // only on a left click while minimized.
+                // Restores the window only on a left click while minimized.
                 if (e.Button == MouseButtons.Left)
                     if (this.WindowState == FormWindowState.Minimized)
                     {
@@ -1167,16 +1166,16 @@ namespace zhfwpt
         }
 
 
-        private void btnVersion_Click(object sender, EventArgs e)
+        private void tsmVersion_Click(object sender, EventArgs e)
         {
             try
             {
-                // Turns on message boxes for this run of CreatQr. The flag is reset afterwards
-                // unless CreatQr exits the app first.
-                IDCardState = true;
+                // Turns on message boxes for this run of CheckUpdate. The flag is reset afterwards
+                // unless CheckUpdate exits the app first.
+                manualCheck = true;
                 //系统自检
-                CreatQr();
-                IDCardState = false;
+                CheckUpdate();
+                manualCheck = false;
             }                                 
             catch (Exception)
             {
@@ -1212,7 +1211,7 @@ namespace zhfwpt
             }
         }
 
-        private void btnDelete_Click(object sender, EventArgs e)
+        private void tsmDeleteRow_Click(object sender, EventArgs e)
         {
             // 清理当前记录
             try
@@ -1326,7 +1325,7 @@ namespace zhfwpt
 
 
         //点击按钮，进入开票平台界面
-        private void tsmJump_Click(object sender, EventArgs e)
+        private void pictureBoxJump_Click(object sender, EventArgs e)
         {
             try
             {
@@ -1378,7 +1377,7 @@ namespace zhfwpt
                 {
 
                     // Walks backwards so removing row i does not move rows not yet visited. It
-                    // removes rows whose status was set to Constant.NULLCHAR by UpdateIEState. A
+                    // removes rows whose status was set to Constant.NULLCHAR by UpdateRowState. A
                     // null status value throws and stops the loop.
                     for (int i = (dataGridView1.RowCount - 1); i >= 0; i--)
                     {
@@ -1403,7 +1402,7 @@ namespace zhfwpt
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="e"></param>
-        private void pictureBoxSearch_Click_1(object sender, EventArgs e)
+        private void pictureBoxSearch_Click(object sender, EventArgs e)
         {
 
             try
@@ -1456,9 +1455,9 @@ namespace zhfwpt
                         string strReturnYwlx = (string)dataGridView1.Rows[n].Cells["Col_bizName"].Value;
                         string strReturnRq = (string)dataGridView1.Rows[n].Cells["Col_bizDate"].Value;
                         string id = (string)dataGridView1.Rows[n].Cells["Col_id"].Value;
-                        indexRow = dataGridView1.Rows[n];
+                        openedRow = dataGridView1.Rows[n];
 
-                        ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateIEState);
+                        ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateRowState);
                         FrmInfo frm = new FrmInfo(strReturnLsh,
                                                  strReturnYwlx,
                                                 strReturnRq,
@@ -1531,12 +1530,12 @@ namespace zhfwpt
         /// <param name="e"></param>
         private void contextMenuStrip_Closing(object sender, ToolStripDropDownClosingEventArgs e)
         {
-            rfshFlag = false;
+            menuOpen = false;
         }
 
         private void contextMenuStrip_Opening(object sender, System.ComponentModel.CancelEventArgs e)
         {
-            rfshFlag = true;
+            menuOpen = true;
         }
 
         #endregion
@@ -1548,7 +1547,7 @@ namespace zhfwpt
         /// </summary>
         private void Firstprocess()
         {
-            // Order on threadFirst: login, browser, queue listener, update-check thread, then the
+            // Order on threadLogin: login, browser, queue listener, update-check thread, then the
             // 12-hour timer. A refused login returns before the listener starts. An exception
             // shows a notice and exits the app.
             bool IfSuccess = false;
@@ -1557,14 +1556,14 @@ namespace zhfwpt
             {
                 // 获取机器码
                 HardwareInfoReader reader = new HardwareInfoReader();
-                buf = reader.GetBaseBoardSerialNumber();
-                buf = buf + "@@" + reader.GetBiosSerialNumber();
-                buf = buf + "@@" + reader.GetDiskSerialNumber();
-                buf = buf + "@@" + reader.GetEnabledMacAddress();
-                buf = Regex.Replace(buf, "\\s", "");
-                log.Info("本地计算机串号：" + buf);
+                machineCode = reader.GetBaseBoardSerialNumber();
+                machineCode = machineCode + "@@" + reader.GetBiosSerialNumber();
+                machineCode = machineCode + "@@" + reader.GetDiskSerialNumber();
+                machineCode = machineCode + "@@" + reader.GetEnabledMacAddress();
+                machineCode = Regex.Replace(machineCode, "\\s", "");
+                log.Info("本地计算机串号：" + machineCode);
                 zhfwpt.cc.vicp.welreza.YYWebService ws = new YYWebService();
-                string outInfo = ws.login(buf);
+                string outInfo = ws.login(machineCode);
                 log.Info("调取login返回结果");
                 DetailedResponse loginInfo = ResponseParser.ParseDetailedResponse(outInfo);
 
@@ -1649,9 +1648,9 @@ namespace zhfwpt
             {
                 // The listener gets this form's queue. Its messages are then handled one per timer
                 // tick.
-                mAMQ = new QueueListener(queue);
+                queueListener = new QueueListener(queue);
 
-                mAMQ.Start();
+                queueListener.Start();
             }
             catch (Exception ex)
             {
@@ -1661,9 +1660,9 @@ namespace zhfwpt
             // 检查版本更新
             try
             {
-                // The automatic update check runs with IDCardState false, so it fails quietly.
-                threadSecond = new Thread(CreatQr);
-                threadSecond.Start();
+                // The automatic update check runs with manualCheck false, so it fails quietly.
+                threadUpdate = new Thread(CheckUpdate);
+                threadUpdate.Start();
             }
             catch (Exception ex)
             {
@@ -1693,12 +1692,12 @@ namespace zhfwpt
         /// <summary>
         /// 设置接收列状态
         /// </summary>
-        private void UpdateIEState()
+        private void UpdateRowState()
         {
             try
             {
-                // indexRow is null until a row has been opened. The error is then swallowed.
-                indexRow.Cells["Col_Esult"].Value = Constant.NULLCHAR;
+                // openedRow is null until a row has been opened. The error is then swallowed.
+                openedRow.Cells["Col_Esult"].Value = Constant.NULLCHAR;
             }
             catch (Exception)
             {
@@ -1787,7 +1786,7 @@ namespace zhfwpt
             this.notifyIcon.Text = "我帮开票";
             this.notifyIcon.Visible = true;
             this.notifyIcon.BalloonTipClicked += new System.EventHandler(this.notifyIcon_BalloonTipClicked);
-            this.notifyIcon.MouseDown += new System.Windows.Forms.MouseEventHandler(this.notifyIcon_MouseDoubleClick);
+            this.notifyIcon.MouseDown += new System.Windows.Forms.MouseEventHandler(this.notifyIcon_MouseDown);
             // 
             // contextMenuStrip
             // 
@@ -1835,7 +1834,7 @@ namespace zhfwpt
             this.tsmVersion.Name = "tsmVersion";
             this.tsmVersion.Size = new System.Drawing.Size(152, 22);
             this.tsmVersion.Text = "系统自检";
-            this.tsmVersion.Click += new System.EventHandler(this.btnVersion_Click);
+            this.tsmVersion.Click += new System.EventHandler(this.tsmVersion_Click);
             // 
             // toolStripSeparator2
             // 
@@ -1988,7 +1987,7 @@ namespace zhfwpt
             this.tsmDeleteRow.Name = "tsmDeleteRow";
             this.tsmDeleteRow.Size = new System.Drawing.Size(148, 22);
             this.tsmDeleteRow.Text = "清理记录";
-            this.tsmDeleteRow.Click += new System.EventHandler(this.btnDelete_Click);
+            this.tsmDeleteRow.Click += new System.EventHandler(this.tsmDeleteRow_Click);
             // 
             // tsmDelete
             // 
@@ -2128,7 +2127,7 @@ namespace zhfwpt
             this.pictureBoxSearch.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom;
             this.pictureBoxSearch.TabIndex = 12;
             this.pictureBoxSearch.TabStop = false;
-            this.pictureBoxSearch.Click += new System.EventHandler(this.pictureBoxSearch_Click_1);
+            this.pictureBoxSearch.Click += new System.EventHandler(this.pictureBoxSearch_Click);
             this.pictureBoxSearch.MouseLeave += new System.EventHandler(this.pictureBoxSearch_MouseLeave);
             this.pictureBoxSearch.MouseHover += new System.EventHandler(this.pictureBoxSearch_MouseHover);
             // 
@@ -2143,7 +2142,7 @@ namespace zhfwpt
             this.pictureBoxJump.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom;
             this.pictureBoxJump.TabIndex = 11;
             this.pictureBoxJump.TabStop = false;
-            this.pictureBoxJump.Click += new System.EventHandler(this.tsmJump_Click);
+            this.pictureBoxJump.Click += new System.EventHandler(this.pictureBoxJump_Click);
             // 
             // pictureBoxCode
             // 
