@@ -37,9 +37,9 @@ namespace zhfwpt.Tests
             {
                 DataGridViewRow top = Grid(form).Rows[0];
                 Assert.Equal(new object[] { 2, "李四", "已签到", "2", "3", "4" },
-                    new[] { top.Cells["RSID"].Value, top.Cells["Col_ywsLsh"].Value, top.Cells["Col_Esult"].Value,
-                        top.Cells["Col_bizName"].Value, top.Cells["Col_bizDate"].Value, top.Cells["Col_id"].Value });
-                Assert.Equal("发票代开", Grid(form).Rows[1].Cells["Col_id"].Value);
+                    new[] { top.Cells["RSID"].Value, top.Cells["Col_Name"].Value, top.Cells["Col_Status"].Value,
+                        top.Cells["Col_IdCard"].Value, top.Cells["Col_BizTime"].Value, top.Cells["Col_BizName"].Value });
+                Assert.Equal("发票代开", Grid(form).Rows[1].Cells["Col_BizName"].Value);
 
                 Type(form, "王五|3|4");
                 Assert.Equal(2, Grid(form).RowCount);
@@ -133,8 +133,8 @@ namespace zhfwpt.Tests
                     return DialogResult.None;
                 });
                 Assert.Equal(new[] { "姓名：张三", "证件号码：110", "业务时间：2026-12-15 10:00", "业务名称：发票代开" }, shown);
-                Assert.Equal(new object[] { "王五", "李四", "张三" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_ywsLsh"].Value));
-                Assert.Equal(new object[] { "已签到", "已签到", Constant.NULLCHAR }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Esult"].Value));
+                Assert.Equal(new object[] { "王五", "李四", "张三" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Name"].Value));
+                Assert.Equal(new object[] { "已签到", "已签到", Constant.NULLCHAR }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Status"].Value));
             }
         }
 
@@ -147,7 +147,7 @@ namespace zhfwpt.Tests
                 Answering(() => Call(form, "tsmDeleteRow_Click", null, null), DialogResult.No);
                 Assert.Equal(3, Grid(form).RowCount);
                 Answering(() => Call(form, "tsmDeleteRow_Click", null, null), DialogResult.Yes);
-                Assert.Equal(new object[] { "c", "a" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_ywsLsh"].Value));
+                Assert.Equal(new object[] { "c", "a" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Name"].Value));
             }
         }
 
@@ -156,10 +156,10 @@ namespace zhfwpt.Tests
         {
             using (FrmService form = WithRows("a|1|2|3", "b|1|2|3", "c|1|2|3"))
             {
-                Grid(form).Rows[0].Cells["Col_Esult"].Value = Constant.NULLCHAR;
-                Grid(form).Rows[2].Cells["Col_Esult"].Value = Constant.NULLCHAR;
+                Grid(form).Rows[0].Cells["Col_Status"].Value = Constant.NULLCHAR;
+                Grid(form).Rows[2].Cells["Col_Status"].Value = Constant.NULLCHAR;
                 Answering(() => Call(form, "tsmDelete_Click", null, null), DialogResult.Yes);
-                Assert.Equal(new object[] { "b" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_ywsLsh"].Value));
+                Assert.Equal(new object[] { "b" }, Grid(form).Rows.Cast<DataGridViewRow>().Select(r => r.Cells["Col_Name"].Value));
             }
         }
     }

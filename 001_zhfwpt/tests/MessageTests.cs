@@ -61,7 +61,7 @@ namespace zhfwpt.Tests
                 Receive(form, "a|b|c|d");
                 Receive(form, "e|f|g|h");
                 DataGridViewRow top = Get<DataGridView>(form, "dataGridView1").Rows[0];
-                Assert.Equal(new object[] { "e", "已签到", "f", "g", "h" }, new[] { "Col_ywsLsh", "Col_Esult", "Col_bizName", "Col_bizDate", "Col_id" }.Select(c => top.Cells[c].Value));
+                Assert.Equal(new object[] { "e", "已签到", "f", "g", "h" }, new[] { "Col_Name", "Col_Status", "Col_IdCard", "Col_BizTime", "Col_BizName" }.Select(c => top.Cells[c].Value));
                 Assert.True(Get<NotifyIcon>(form, "notifyIcon").Visible);
             }
         }

@@ -108,11 +108,11 @@ namespace zhfwpt
         private System.Windows.Forms.PictureBox pictureBoxCode;
         private System.Windows.Forms.DataGridViewTextBoxColumn Col_RSID;
         private System.Windows.Forms.DataGridViewTextBoxColumn Col_Time;
-        private System.Windows.Forms.DataGridViewTextBoxColumn Col_ywsLsh;
-        private System.Windows.Forms.DataGridViewTextBoxColumn Col_Esult;
-        private System.Windows.Forms.DataGridViewTextBoxColumn Col_bizName;
-        private System.Windows.Forms.DataGridViewTextBoxColumn Col_bizDate;
-        private System.Windows.Forms.DataGridViewTextBoxColumn Col_id;
+        private System.Windows.Forms.DataGridViewTextBoxColumn Col_Name;
+        private System.Windows.Forms.DataGridViewTextBoxColumn Col_Status;
+        private System.Windows.Forms.DataGridViewTextBoxColumn Col_IdCard;
+        private System.Windows.Forms.DataGridViewTextBoxColumn Col_BizTime;
+        private System.Windows.Forms.DataGridViewTextBoxColumn Col_BizName;
         private System.Windows.Forms.ToolStripMenuItem tsmDelete;
         private System.Windows.Forms.PictureBox pictureBoxSearch;
         private System.Windows.Forms.TextBox tbIDCard;
@@ -522,9 +522,8 @@ namespace zhfwpt
                         DataGridViewRow dataGridRow = new DataGridViewRow();
                         dataGridRow.CreateCells(dataGridView1);
                         int n = 0;
-                        // Cells follow the column order: RSID, time, name (Col_ywsLsh), status, ID
-                        // number (Col_bizName), business time (Col_bizDate), business name
-                        // (Col_id). The column names differ from their header texts.
+                        // Cells follow the column order: RSID, time, name, status, ID number,
+                        // business time, business name.
                         dataGridRow.Cells[n++].Value = k;
                         dataGridRow.Cells[n++].Value = System.DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss");
                         dataGridRow.Cells[n++].Value = name;
@@ -885,18 +884,18 @@ namespace zhfwpt
         {
             try
             {
-                string ywsLsh = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_ywsLsh"].Value;
-                string bizName = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_bizName"].Value;
-                string bizDate = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_bizDate"].Value;
-                string id = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_id"].Value;
+                string name = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_Name"].Value;
+                string idCard = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_IdCard"].Value;
+                string bizTime = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_BizTime"].Value;
+                string bizName = (string)dataGridView1.Rows[e.RowIndex].Cells["Col_BizName"].Value;
 
                 // Saved so the callback given to FrmInfo can mark this row's status.
                 openedRow = dataGridView1.Rows[e.RowIndex];
                 ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateRowState);
-                FrmInfo frm = new FrmInfo(ywsLsh,
+                FrmInfo frm = new FrmInfo(name,
+                                         idCard,
+                                         bizTime,
                                          bizName,
-                                         bizDate,
-                                         id,
                                         true,
                                         onBtnClick);
                 frm.ShowDialog();
@@ -1382,7 +1381,7 @@ namespace zhfwpt
                     for (int i = (dataGridView1.RowCount - 1); i >= 0; i--)
                     {
                         Application.DoEvents();
-                        if (dataGridView1.Rows[i].Cells["Col_Esult"].Value.Equals(Constant.NULLCHAR))
+                        if (dataGridView1.Rows[i].Cells["Col_Status"].Value.Equals(Constant.NULLCHAR))
                         {
                             dataGridView1.Rows.RemoveAt(i);
                         }
@@ -1427,41 +1426,41 @@ namespace zhfwpt
                 else
                 {
 
-                    bool b = false;
+                    bool found = false;
                     Int32 n = 0;
-                    string indexAll = AppSettings.SearchKey;
+                    string key = AppSettings.SearchKey;
                     for (n = 0; n < dataGridView1.RowCount; n++)
                     {
                         Application.DoEvents();
 
-                        string strReturnBh = (string)dataGridView1.Rows[n].Cells["Col_ywsLsh"].Value;
+                        string name = (string)dataGridView1.Rows[n].Cells["Col_Name"].Value;
 
                         // Substring match on the name column. Only the first match from the top is
                         // selected and opened.
-                        if (strReturnBh.IndexOf(indexAll) >= 0)
+                        if (name.IndexOf(key) >= 0)
                         {
                             dataGridView1.Rows[n].Selected = true;
-                            b = true;
+                            found = true;
                             break;
                         }
                     }
-                    if (!b)
+                    if (!found)
                     {
                         System.Windows.Forms.MessageBox.Show("记录未查询到", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     }
                     else
                     {
-                        string strReturnLsh = (string)dataGridView1.Rows[n].Cells["Col_ywsLsh"].Value;
-                        string strReturnYwlx = (string)dataGridView1.Rows[n].Cells["Col_bizName"].Value;
-                        string strReturnRq = (string)dataGridView1.Rows[n].Cells["Col_bizDate"].Value;
-                        string id = (string)dataGridView1.Rows[n].Cells["Col_id"].Value;
+                        string name = (string)dataGridView1.Rows[n].Cells["Col_Name"].Value;
+                        string idCard = (string)dataGridView1.Rows[n].Cells["Col_IdCard"].Value;
+                        string bizTime = (string)dataGridView1.Rows[n].Cells["Col_BizTime"].Value;
+                        string bizName = (string)dataGridView1.Rows[n].Cells["Col_BizName"].Value;
                         openedRow = dataGridView1.Rows[n];
 
                         ButtonClickedDelegate onBtnClick = new ButtonClickedDelegate(UpdateRowState);
-                        FrmInfo frm = new FrmInfo(strReturnLsh,
-                                                 strReturnYwlx,
-                                                strReturnRq,
-                                                id,
+                        FrmInfo frm = new FrmInfo(name,
+                                                 idCard,
+                                                bizTime,
+                                                bizName,
                                                 true,
                                                 onBtnClick);
                         frm.ShowDialog();
@@ -1697,7 +1696,7 @@ namespace zhfwpt
             try
             {
                 // openedRow is null until a row has been opened. The error is then swallowed.
-                openedRow.Cells["Col_Esult"].Value = Constant.NULLCHAR;
+                openedRow.Cells["Col_Status"].Value = Constant.NULLCHAR;
             }
             catch (Exception)
             {
@@ -1738,11 +1737,11 @@ namespace zhfwpt
             this.dataGridView1 = new System.Windows.Forms.DataGridView();
             this.Col_RSID = new System.Windows.Forms.DataGridViewTextBoxColumn();
             this.Col_Time = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            this.Col_ywsLsh = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            this.Col_Esult = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            this.Col_bizName = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            this.Col_bizDate = new System.Windows.Forms.DataGridViewTextBoxColumn();
-            this.Col_id = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            this.Col_Name = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            this.Col_Status = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            this.Col_IdCard = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            this.Col_BizTime = new System.Windows.Forms.DataGridViewTextBoxColumn();
+            this.Col_BizName = new System.Windows.Forms.DataGridViewTextBoxColumn();
             this.contextMenuGrid = new System.Windows.Forms.ContextMenuStrip(this.components);
             this.tsmDeleteRow = new System.Windows.Forms.ToolStripMenuItem();
             this.tsmDelete = new System.Windows.Forms.ToolStripMenuItem();
@@ -1895,11 +1894,11 @@ namespace zhfwpt
             this.dataGridView1.Columns.AddRange(new System.Windows.Forms.DataGridViewColumn[] {
             this.Col_RSID,
             this.Col_Time,
-            this.Col_ywsLsh,
-            this.Col_Esult,
-            this.Col_bizName,
-            this.Col_bizDate,
-            this.Col_id});
+            this.Col_Name,
+            this.Col_Status,
+            this.Col_IdCard,
+            this.Col_BizTime,
+            this.Col_BizName});
             this.dataGridView1.ContextMenuStrip = this.contextMenuGrid;
             this.dataGridView1.Location = new System.Drawing.Point(-2, -6);
             this.dataGridView1.Margin = new System.Windows.Forms.Padding(0);
@@ -1932,47 +1931,47 @@ namespace zhfwpt
             this.Col_Time.ToolTipText = "签到时间";
             this.Col_Time.Width = 95;
             // 
-            // Col_ywsLsh
+            // Col_Name
             // 
             dataGridViewCellStyle2.BackColor = System.Drawing.Color.White;
-            this.Col_ywsLsh.DefaultCellStyle = dataGridViewCellStyle2;
-            this.Col_ywsLsh.HeaderText = "姓名";
-            this.Col_ywsLsh.Name = "Col_ywsLsh";
-            this.Col_ywsLsh.ReadOnly = true;
-            this.Col_ywsLsh.ToolTipText = "客户姓名";
-            this.Col_ywsLsh.Width = 179;
+            this.Col_Name.DefaultCellStyle = dataGridViewCellStyle2;
+            this.Col_Name.HeaderText = "姓名";
+            this.Col_Name.Name = "Col_Name";
+            this.Col_Name.ReadOnly = true;
+            this.Col_Name.ToolTipText = "客户姓名";
+            this.Col_Name.Width = 179;
             // 
-            // Col_Esult
+            // Col_Status
             // 
-            this.Col_Esult.HeaderText = "状态";
-            this.Col_Esult.Name = "Col_Esult";
-            this.Col_Esult.ReadOnly = true;
-            this.Col_Esult.ToolTipText = "签到状态";
-            this.Col_Esult.Width = 42;
+            this.Col_Status.HeaderText = "状态";
+            this.Col_Status.Name = "Col_Status";
+            this.Col_Status.ReadOnly = true;
+            this.Col_Status.ToolTipText = "签到状态";
+            this.Col_Status.Width = 42;
             // 
-            // Col_bizName
+            // Col_IdCard
             // 
-            this.Col_bizName.HeaderText = "证件号码";
-            this.Col_bizName.Name = "Col_bizName";
-            this.Col_bizName.ReadOnly = true;
-            this.Col_bizName.Visible = false;
-            this.Col_bizName.Width = 180;
+            this.Col_IdCard.HeaderText = "证件号码";
+            this.Col_IdCard.Name = "Col_IdCard";
+            this.Col_IdCard.ReadOnly = true;
+            this.Col_IdCard.Visible = false;
+            this.Col_IdCard.Width = 180;
             // 
-            // Col_bizDate
+            // Col_BizTime
             // 
-            this.Col_bizDate.HeaderText = "业务时间";
-            this.Col_bizDate.Name = "Col_bizDate";
-            this.Col_bizDate.ReadOnly = true;
-            this.Col_bizDate.Visible = false;
-            this.Col_bizDate.Width = 500;
+            this.Col_BizTime.HeaderText = "业务时间";
+            this.Col_BizTime.Name = "Col_BizTime";
+            this.Col_BizTime.ReadOnly = true;
+            this.Col_BizTime.Visible = false;
+            this.Col_BizTime.Width = 500;
             // 
-            // Col_id
+            // Col_BizName
             // 
-            this.Col_id.HeaderText = "业务名称";
-            this.Col_id.Name = "Col_id";
-            this.Col_id.ReadOnly = true;
-            this.Col_id.Visible = false;
-            this.Col_id.Width = 400;
+            this.Col_BizName.HeaderText = "业务名称";
+            this.Col_BizName.Name = "Col_BizName";
+            this.Col_BizName.ReadOnly = true;
+            this.Col_BizName.Visible = false;
+            this.Col_BizName.Width = 400;
             // 
             // contextMenuGrid
             // 
