@@ -270,12 +270,12 @@ namespace zhfwpt
                 zhfwpt.cc.vicp.welreza.YYWebService yysvr = new YYWebService();
                 string result = yysvr.FetchNotice();
                 log.Info("从业务接口CheckUpdate获取返回的结果");
-                ExtendedResponse checkObj = ResponseParser.ParseExtendedResponse(result);
+                ExtendedResponse notice = ResponseParser.ParseExtendedResponse(result);
 
                 // Automatic check flow: notice fails, stop quietly; version matches, stop; update
                 // flag set, stop unless checked by hand. Only then fetch the file list and start
                 // Update.exe.
-                if (!checkObj.GetReturnCode().Equals(Constant.CHECKSUCCESS))
+                if (!notice.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     if (manualCheck)//仅在手动检查时提示
                     {
@@ -283,7 +283,7 @@ namespace zhfwpt
                     }
                     return;
                 }
-                if (checkObj.GetVersion().Equals(AppSettings.AppVersion))
+                if (notice.GetVersion().Equals(AppSettings.AppVersion))
                 {
                     if (manualCheck)
                     {
@@ -293,16 +293,15 @@ namespace zhfwpt
                 }
                 // A success update flag lets only a manual check go on to update. The automatic
                 // check at startup stops here.
-                if (checkObj.GetUpdateFlag().Equals(Constant.CHECKSUCCESS) && !manualCheck)
+                if (notice.GetUpdateFlag().Equals(Constant.CHECKSUCCESS) && !manualCheck)
                 {                    
                     return;
                 }
 
-                zhfwpt.cc.vicp.welreza.YYWebService yysvr1 = new YYWebService();
-                result = yysvr1.getBbcb();
+                result = yysvr.getBbcb();
                 log.Info("从业务接口获取返回的结果CheckUpdate为：" + result);
-                FileListResponse checkObj1 = ResponseParser.ParseItemListResponse(result);
-                if (!checkObj1.GetReturnCode().Equals(Constant.CHECKSUCCESS))
+                FileListResponse fileList = ResponseParser.ParseItemListResponse(result);
+                if (!fileList.GetReturnCode().Equals(Constant.CHECKSUCCESS))
                 {
                     if (manualCheck)//仅在手动检查时提示
                     {
@@ -311,19 +310,19 @@ namespace zhfwpt
                     return;
                 }
 
-                Dictionary<String, String> paramMap = new Dictionary<string, string>();
-                for (int i = 0; i < checkObj1.GetItems().Count; i++)
+                Dictionary<String, String> files = new Dictionary<string, string>();
+                for (int i = 0; i < fileList.GetItems().Count; i++)
                 {
                     Application.DoEvents();
                     // Dictionary.Add throws on a duplicate item name. The catch below then logs it
                     // and the update is abandoned.
-                    paramMap.Add(checkObj1.GetItems()[i].GetName(), checkObj1.GetItems()[i].GetValue());
+                    files.Add(fileList.GetItems()[i].GetName(), fileList.GetItems()[i].GetValue());
 
                 }
 
                 // The update starts only after the info file is written. A false return ends the
                 // check with no message.
-                bool outcome = WriteUpdateFile(checkObj.GetVersion(), paramMap);
+                bool outcome = WriteUpdateFile(notice.GetVersion(), files);
                 if (!outcome)
                 {
                     return;
@@ -455,10 +454,9 @@ namespace zhfwpt
                 }
                 else
                 {
-                    int n = lbNotice.Left;
                     if (lbNotice.Left > 30)
                     {
-                        lbNotice.Left = n - 5;
+                        lbNotice.Left = lbNotice.Left - 5;
                     }
                     else
                     {
@@ -508,13 +506,12 @@ namespace zhfwpt
                     //防止推送空值
                     if(message.IndexOf("|") > 0)
                     {
-                        string newMessage = message;
-                        string[] arry = newMessage.Split('|');
+                        string[] parts = message.Split('|');
                         int j = 0;
-                        string name = arry[j++];
-                        string idCard = arry[j++];
-                        string bizTime = arry[j++];
-                        string bizName = arry[j++];
+                        string name = parts[j++];
+                        string idCard = parts[j++];
+                        string bizTime = parts[j++];
+                        string bizName = parts[j++];
 
                         // Serial number for the hidden RSID column, equal to the row count plus
                         // one. Rows go in at index 0, so the newest check-in is on top.
@@ -579,8 +576,7 @@ namespace zhfwpt
                 }
                 Application.DoEvents();
                 zhfwpt.cc.vicp.welreza.YYWebService ws = new YYWebService();
-                string outInfo = "";
-                outInfo = ws.login(machineCode);
+                string outInfo = ws.login(machineCode);
                 log.Info("调取login返回结果");
                 DetailedResponse loginInfo = ResponseParser.ParseDetailedResponse(outInfo);
 
@@ -1007,13 +1003,13 @@ namespace zhfwpt
                     System.Windows.Forms.MessageBox.Show("二维码未生成", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     return;
                 }
-                PrintDialog prit = new PrintDialog();
+                PrintDialog printDialog = new PrintDialog();
 
-                prit.UseEXDialog = true;
+                printDialog.UseEXDialog = true;
 
-                prit.Document = printDocument;
+                printDialog.Document = printDocument;
 
-                if (prit.ShowDialog(this) == DialogResult.OK)
+                if (printDialog.ShowDialog(this) == DialogResult.OK)
                 {
                     try
                     {
@@ -1493,17 +1489,17 @@ namespace zhfwpt
                 // four parts, or with no '|' after position 0, is just cleared.
                 if (buffer.IndexOf("|") > 0)
                 {
-                    string[] arry = buffer.Split('|');
-                    if (arry.Length < 4)
+                    string[] parts = buffer.Split('|');
+                    if (parts.Length < 4)
                     {
                         tbIDCard.Text = "";
                         return;
                     }
                     int j = 0;
-                    string name = arry[j++];
-                    string idCard = arry[j++];
-                    string bizTime = arry[j++];
-                    string bizName = arry[j++];
+                    string name = parts[j++];
+                    string idCard = parts[j++];
+                    string bizTime = parts[j++];
+                    string bizName = parts[j++];
                     // j is reused here as the RSID serial, like k in getReceiveMsgByMq.
                     j = dataGridView1.Rows.Count + 1;
                     DataGridViewRow dataGridRow = new DataGridViewRow();
