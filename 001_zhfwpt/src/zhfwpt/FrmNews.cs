@@ -21,7 +21,7 @@ namespace zhfwpt {
                 // Keeps a 5-pixel gap from the working area's right and bottom edges, wherever the
                 // taskbar is; e.g. a 1920-wide working area from 0 and a 300-wide form give x = 1615.
                 int x = workingArea.Right - base.Width - 5;
-                int y = (Screen.PrimaryScreen.WorkingArea.Bottom - base.Height) - 5;
+                int y = workingArea.Bottom - base.Height - 5;
                 Point screenPos = new Point(x, y);
                 // The result is discarded; x and y are already screen coordinates.
                 base.PointToScreen(screenPos);
