@@ -11,7 +11,7 @@ namespace zhfwpt {
         private IContainer components;
         private TextBox txtKey;
         private Label label1;
-        private Button btnQc;
+        private Button btnClear;
         private Button btnOk;
 
         public FrmSearch() {
@@ -21,7 +21,7 @@ namespace zhfwpt {
             AppConfig.AppSettings.SearchKey = "";
         }
 
-        private void btnQc_Click(object sender, EventArgs e) {
+        private void btnClear_Click(object sender, EventArgs e) {
             this.txtKey.Clear();
         }
 
@@ -77,7 +77,7 @@ namespace zhfwpt {
             ComponentResourceManager resources = new ComponentResourceManager(typeof(FrmSearch));
             this.txtKey = new TextBox();
             this.label1 = new Label();
-            this.btnQc = new Button();
+            this.btnClear = new Button();
             this.btnOk = new Button();
             this.SuspendLayout();
             // 
@@ -101,18 +101,18 @@ namespace zhfwpt {
             this.label1.TabIndex = 22;
             this.label1.Text = Resources2.LocalStrings.GetString(3232);
             // 
-            // btnQc
+            // btnClear
             // 
-            this.btnQc.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
-            this.btnQc.ImageAlign = ContentAlignment.MiddleLeft;
-            this.btnQc.Location = new Point(178, 57);
-            this.btnQc.Margin = new Padding(3, 4, 3, 4);
-            this.btnQc.Name = Resources2.LocalStrings.GetString(1714);
-            this.btnQc.Size = new Size(80, 33);
-            this.btnQc.TabIndex = 3;
-            this.btnQc.Text = Resources2.LocalStrings.GetString(1734);
-            this.btnQc.UseVisualStyleBackColor = true;
-            this.btnQc.Click += new EventHandler(this.btnQc_Click);
+            this.btnClear.Font = new Font(Resources2.LocalStrings.GetString(1968), 9f);
+            this.btnClear.ImageAlign = ContentAlignment.MiddleLeft;
+            this.btnClear.Location = new Point(178, 57);
+            this.btnClear.Margin = new Padding(3, 4, 3, 4);
+            this.btnClear.Name = Resources2.LocalStrings.GetString(1714);
+            this.btnClear.Size = new Size(80, 33);
+            this.btnClear.TabIndex = 3;
+            this.btnClear.Text = Resources2.LocalStrings.GetString(1734);
+            this.btnClear.UseVisualStyleBackColor = true;
+            this.btnClear.Click += new EventHandler(this.btnClear_Click);
             // 
             // btnOk
             // 
@@ -134,7 +134,7 @@ namespace zhfwpt {
             this.ClientSize = new Size(310, 108);
             this.Controls.Add(this.txtKey);
             this.Controls.Add(this.label1);
-            this.Controls.Add(this.btnQc);
+            this.Controls.Add(this.btnClear);
             this.Controls.Add(this.btnOk);
             this.FormBorderStyle = FormBorderStyle.FixedSingle;
             this.Icon = (Icon)resources.GetObject(Resources2.LocalStrings.GetString(1784));
