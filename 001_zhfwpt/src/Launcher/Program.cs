@@ -23,7 +23,7 @@ namespace Launcher
 					return;
 				}
 				Application.EnableVisualStyles();
-				Application.SetCompatibleTextRenderingDefault(defaultValue: false);
+				Application.SetCompatibleTextRenderingDefault(false);
 				Application.Run(new zhfwpt.FrmService());
 			}
 			catch (Exception ex)
