@@ -201,20 +201,15 @@ namespace HardwareInfo
 			try
 			{
 				string result = "";
-				ManagementClass managementClass = new ManagementClass("Win32_NetworkAdapterConfiguration");
-				ManagementObjectCollection instances = managementClass.GetInstances();
-				using ManagementObjectCollection.ManagementObjectEnumerator enumerator = instances.GetEnumerator();
-				while (enumerator.MoveNext())
+				ManagementObjectCollection instances = new ManagementClass("Win32_NetworkAdapterConfiguration").GetInstances();
+				foreach (ManagementObject item in instances)
 				{
-					ManagementObject managementObject = (ManagementObject)enumerator.Current;
-					if ((bool)managementObject["IPEnabled"])
+					if ((bool)item["IPEnabled"])
 					{
-						result = managementObject["MacAddress"].ToString();
+						result = item["MacAddress"].ToString();
 						break;
 					}
 				}
-				instances = null;
-				managementClass = null;
 				return result;
 			}
 			catch
