@@ -33,7 +33,6 @@ Public Class Log
                     sw.Close()
                 End If
             End Try
-            sw = Nothing
         End SyncLock
     End Sub
 

@@ -35,8 +35,7 @@ Module PublicModule
     End Function
 
     Public Function WriteINI(ByVal Section As String, ByVal AppName As String, ByVal lpDefault As String, ByVal FileName As String) As Long
-        Dim reuslt As Long = WritePrivateProfileString(Section, AppName, lpDefault, FileName)
-        Return reuslt
+        Return WritePrivateProfileString(Section, AppName, lpDefault, FileName)
     End Function
 
     Public Function GetIniValues(ByVal Section As String, ByVal FileName As String) As Dictionary(Of String, String)
@@ -63,8 +62,7 @@ Module PublicModule
 
     Public Function getResult(ByVal str As String) As String
         ' Accepts both spellings of the wrapper, so "{Result:OK}" gives "OK".
-        Dim res As String = str.Replace("{Result:", "").Replace("{Reslut:", "").Replace("}", "")
-        Return res
+        Return str.Replace("{Result:", "").Replace("{Reslut:", "").Replace("}", "")
     End Function
 
     Private Sub TimeoutCallback(ByVal [state] As Object, ByVal timedOut As Boolean)
@@ -82,8 +80,8 @@ Module PublicModule
         Try
             Dim tmpPos As Integer = InStrRev(url, "/")
             Dim fileName As String = url.Substring(tmpPos, url.Length - tmpPos)
-            Dim tmp As New System.Net.WebClient()
-            tmp.DownloadFile(url, System.Windows.Forms.Application.StartupPath & "\tmp\" & fileName)
+            Dim client As New System.Net.WebClient()
+            client.DownloadFile(url, System.Windows.Forms.Application.StartupPath & "\tmp\" & fileName)
             Return "OK"
         Catch ex As Exception
             Log.writeLog(ex)

@@ -1,14 +1,12 @@
 Imports System.Xml
 Imports System.IO
-Imports System.IO.IsolatedStorage
-Imports System.IO.Compression
 
 
 Public Class Update
 
     Private msgList As New List(Of String)
     Private curMsg As Integer = -1
-    Private flag As Boolean = False
+    Private updateDone As Boolean = False
 
     Private Sub Update_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Timer1.Start()
@@ -17,7 +15,7 @@ Public Class Update
     End Sub
 
     Private Sub updateFiles()
-        Dim str As String = ""
+        Dim updateInfo As String = ""
         Dim reader As StreamReader = Nothing
         Try
             Threading.Thread.Sleep(2000)
@@ -27,7 +25,7 @@ Public Class Update
             Dim curDir As String = Directory.GetCurrentDirectory()
             Dim logFile As String = curDir + "\update_" + Date.Now.ToString("yyyy-MM-dd") + ".log"
             reader = New StreamReader(logFile, System.Text.Encoding.GetEncoding("gb2312"))
-            str = reader.ReadToEnd
+            updateInfo = reader.ReadToEnd
 
         Catch ex As Exception
             Log.writeLog(ex)
@@ -40,7 +38,7 @@ Public Class Update
             End If
         End Try
 
-        msgList.Add(str + vbCrLf)
+        msgList.Add(updateInfo + vbCrLf)
 
         Dim curDirectory As String
         Dim updateList() As String
@@ -66,7 +64,7 @@ Public Class Update
                 Directory.CreateDirectory(updatePath)
             End If
 
-            updateList = str.Split("@"c)
+            updateList = updateInfo.Split("@"c)
             If updateList.Length < 2 Then
                 msgList.Add("无可更新文件！" + vbCrLf)
                 MsgBox("更新失败，即将启动主程序。", , "提示")
@@ -109,10 +107,8 @@ Public Class Update
             For Each proc In processList
                 Application.DoEvents()
                 msgList.Add("正在终止线程 PID:" & proc.Id & " ..." & vbCrLf)
-                Dim myProcess As Process
-                myProcess = Process.GetProcessById(proc.Id)
-                myProcess.Kill()
-                myProcess.WaitForExit()
+                proc.Kill()
+                proc.WaitForExit()
             Next
 
             Threading.Thread.Sleep(500)
@@ -125,7 +121,7 @@ Public Class Update
             Next
 
             msgList.Add("更新完成...")
-            flag = True
+            updateDone = True
 
         Catch ex As Exception
             Log.writeLog(ex)
@@ -133,8 +129,6 @@ Public Class Update
             MsgBox("更新失败，请手动启动主程序！", MsgBoxStyle.OkOnly, "提示")
             Application.Exit()
         End Try
-
-        reader = Nothing
 
     End Sub
 
@@ -149,7 +143,7 @@ Public Class Update
                 Next
             End If
 
-            If flag Then
+            If updateDone Then
                 Timer1.Stop()
                 MsgBox("更新完成，即将启动主程序...", MsgBoxStyle.OkOnly, "提示")
                 Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory(), "我帮开票.exe"))

@@ -48,7 +48,7 @@ Public Class UpdateTests
             Assert.Contains("开始下载文件：" & url & "..." & vbCrLf, msgs)
             Assert.Contains("文件" & url & "下载完成！" & vbCrLf, msgs)
             Assert.Equal("更新完成...", msgs.Last())
-            Assert.True(GetField(form, "flag"))
+            Assert.True(GetField(form, "updateDone"))
         End Using
     End Sub
 
@@ -67,7 +67,7 @@ Public Class UpdateTests
             Assert.Contains(String.Format(said, BaseUrl & "/update/" & listed) & vbCrLf, msgs)
             If listed IsNot Nothing Then Assert.Contains("更新失败！" & vbCrLf, msgs)
             Assert.DoesNotContain("更新完成...", msgs)
-            Assert.False(GetField(form, "flag"))
+            Assert.False(GetField(form, "updateDone"))
             If logged IsNot Nothing Then
                 Dim logFile As String = Path.Combine(bin, "Log", "updateLog_" & Date.Now.ToString("yyyy-MM-dd") & ".log")
                 Assert.Contains(logged, File.ReadAllText(logFile, Encoding.GetEncoding("gb2312")))
@@ -92,7 +92,7 @@ Public Class UpdateTests
 
             Assert.Equal({"更新失败，请手动启动主程序！"}, boxes)
             Assert.Equal("更新失败！" & vbCrLf, msgs.Last())
-            Assert.False(GetField(form, "flag"))
+            Assert.False(GetField(form, "updateDone"))
         End Using
     End Sub
 
