@@ -2,7 +2,7 @@ namespace AppConfig
 {
     /// <summary>
     /// Values compared across the program: the web service's success code, and the status that
-    /// marks a row once its details were handled (UpdateIEState), which 清理选中记录 removes.
+    /// marks a row once its details were handled (UpdateRowState), which 清理选中记录 removes.
     /// </summary>
     class Constant
     {
