@@ -6,7 +6,7 @@ using static zhfwpt.Tests.TestHost;
 
 namespace zhfwpt.Tests
 {
-    /// <summary>Jobs 4 to 7: check-ins typed into the list, search, row details and clearing.</summary>
+    /// <summary>Check-ins typed into the list, search, row details and clearing.</summary>
     public class ListTests
     {
         static DataGridView Grid(FrmService form)

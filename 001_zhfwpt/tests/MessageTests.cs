@@ -12,7 +12,7 @@ using static zhfwpt.Tests.TestHost;
 
 namespace zhfwpt.Tests
 {
-    /// <summary>Job 3: broker messages, the timer that hands them on, and the INI helper.</summary>
+    /// <summary>Broker messages, the timer that hands them on, and the INI helper.</summary>
     public class MessageTests
     {
         /// <summary>Sends one text to a broker queue as another STOMP client would.</summary>

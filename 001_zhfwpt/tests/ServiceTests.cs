@@ -14,7 +14,7 @@ using static zhfwpt.Tests.TestHost;
 
 namespace zhfwpt.Tests
 {
-    /// <summary>Jobs 8, 9, 10 and 12: replies of the web service, the QR code, the web windows and the self-check.</summary>
+    /// <summary>Replies of the web service, the QR code, the web windows and the self-check.</summary>
     public class ServiceTests
     {
         public static string Decode(Image image)

@@ -6,7 +6,7 @@ using static zhfwpt.Tests.TestHost;
 
 namespace zhfwpt.Tests
 {
-    /// <summary>Job 1 and 2: start, log-in and what it starts.</summary>
+    /// <summary>Start, log-in and what it starts.</summary>
     public class StartTests
     {
         [Fact]

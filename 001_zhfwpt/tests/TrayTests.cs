@@ -6,7 +6,7 @@ using static zhfwpt.Tests.TestHost;
 
 namespace zhfwpt.Tests
 {
-    /// <summary>Jobs 11 and 13: tray menu, hiding to the tray and back, browser emulation value.</summary>
+    /// <summary>Tray menu, hiding to the tray and back, browser emulation value.</summary>
     public class TrayTests
     {
         [Fact]

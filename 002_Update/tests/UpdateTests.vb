@@ -1,7 +1,7 @@
 Imports System.Text
 
 ''' <summary>
-''' The updater's job (14) through its own code: the hand-off file the main program writes, the
+''' The updater's work through its own code: the hand-off file the main program writes, the
 ''' downloads into tmp\, the move over the old files, the progress lines, and the error log.
 ''' </summary>
 Public Class UpdateTests
