@@ -12,9 +12,9 @@ namespace zhfwpt
 	/// </summary>
 	public class FrmWeb : Form
 	{
-		private string url;
+		private string url = "";
 
-		private string title;
+		private string title = "";
 
 		private IContainer components;
 
@@ -28,22 +28,18 @@ namespace zhfwpt
 
 		public FrmWeb()
 		{
-			url = "";
-			title = "";
 			InitializeComponent();
 		}
 
-		public FrmWeb(string txt, string url, int w, int h)
+		public FrmWeb(string title, string url, int width, int height)
 		{
-			this.url = "";
-			title = "";
 			// InitializeComponent sets a default caption, so title and size are applied after it
 			// to override those designer values.
 			InitializeComponent();
-			title = txt;
+			this.title = title;
 			this.url = url;
-			Width = w;
-			Height = h;
+			Width = width;
+			Height = height;
 		}
 
 		private void FrmWeb_Load(object sender, EventArgs e)
